@@ -1,0 +1,44 @@
+namespace DatenModell
+{
+    public static class ConfigReaderWriterHeidenhain
+    {
+        static string startupDir = GlobalConfiguration.ConfigPfade.configsDirectoryPath + @"\vCheckConfigs";
+        static private string filename = "ConfigHeidenhain.xml";
+
+        static string fullNameToConfig = startupDir + "\\" + filename;
+
+        public static void readConfig()
+        {
+            if (System.IO.File.Exists(fullNameToConfig))
+            {
+                try
+                {
+                    GlobalUtility.SerializeStatic.Deserialize(typeof(DatenModell.globalConfigHeidenhain), fullNameToConfig);
+                }
+                catch (System.Exception)
+                {
+                    System.Windows.Forms.MessageBox.Show("ConfigHeindenhain ist beschädigt. Standard wird neu erstellt", "Fehlerbericht");
+                    writeConfig();
+                }
+            }
+            else
+            {
+                writeConfig();
+            }
+        }
+
+        public static void writeConfig()
+        {
+            try
+            {
+                if (!System.IO.Directory.Exists(startupDir))
+                    System.IO.Directory.CreateDirectory(startupDir);
+                GlobalUtility.SerializeStatic.Serialize(typeof(DatenModell.globalConfigHeidenhain), fullNameToConfig);
+            }
+            catch (System.Exception userException)
+            {
+                System.Windows.Forms.MessageBox.Show("ConfigHeidenhain konnte nicht geschrieben werden: \n" + userException.Message, "Fehlerbericht");
+            }
+        }
+    }
+}

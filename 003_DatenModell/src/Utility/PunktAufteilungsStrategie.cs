@@ -1,0 +1,10 @@
+using System.Collections.Generic;
+using VISICAD;
+
+namespace DatenModell.Utility
+{
+    public interface PunktAufteilungsStrategie
+    {
+        List<VISIPoint> punkteAufteilen(List<VISIElement> elementListe);
+    }
+}

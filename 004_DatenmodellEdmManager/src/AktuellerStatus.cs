@@ -1,0 +1,11 @@
+namespace Datenmodell_EdmManager
+{
+    public enum AktuellerStatus
+    {
+        InVorbereitung = 1,
+        InArbeit = 2,
+        Erledigt = 3,
+        Unterbrochen = 4,
+        Nacharbeit = 5
+    }
+}

@@ -1,0 +1,7 @@
+namespace Datenmodell_EdmManager
+{
+    public interface IHaveStatus
+    {
+        AktuellerStatus Status { get; set; }
+    }
+}

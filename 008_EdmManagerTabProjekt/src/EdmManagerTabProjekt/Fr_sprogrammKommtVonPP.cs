@@ -1,0 +1,6 @@
+using System;
+
+namespace EdmManagerTabProjekt
+{
+    public delegate bool FräsprogrammKommtVonPP(String[] files);
+}

@@ -1,0 +1,7 @@
+namespace EdmManagerTabProjekt
+{
+    public interface IKannListboxenAktualisieren
+    {
+        void AktualisiereListboxen();
+    }
+}

@@ -1,0 +1,9 @@
+namespace GlobalConfiguration
+{
+    public enum User
+    {
+        BrameRel,
+        ZENLELIN,
+        LANROVIA
+    }
+}

@@ -1,0 +1,174 @@
+namespace ZENLELIN.Utility.Datenmodell_VISI
+{
+    using System;
+    using VISICAD;
+    using System.Runtime.InteropServices;
+
+    public static class WorkplaneTransformations
+    {
+        /// <summary>
+        ///     Die Funktion transformiert den gegebenen 3D Vektor von absolut in die aktuelle Arbeitsebene.
+        /// </summary>
+        /// <param name="vectorAbsolut">Der 3D Vektor in absoluten Koordinaten</param>
+        /// <returns> Der 3D Vektor in den aktuellen Arbeitsebenen Koordinaten.</returns>
+        public static VISIVector transformVectorFromAbsToAktuell(VISIVector vectorAbsolut)
+        {
+            VISIWorkPlane kam_DefaultArbeitsebene = (VISIWorkPlane)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("B3E7D5B2-CD22-11D0-BB1E-00A0C928B99F")));
+            kam_DefaultArbeitsebene.GetDefault();
+
+            return transformVectorFromAbsToZielWorkplane(vectorAbsolut, kam_DefaultArbeitsebene);
+        }
+
+        //*************************************************************************************
+        /// <summary>
+        ///     Die Funktion transformiert den gegebenen 3D Vektor von absolut in eine gegebene Zielarbeitsebene.
+        /// </summary>
+        /// <param name="vectorAbsolut">Der 3D Vektor in absoluten Koordinaten</param>
+        /// <param name="zielArbeitsebene">Die gegebene Zielarbeitsebene</param>
+        /// <returns> Der 3D Vektor in den gegebenen Arbeitsebenen Koordinaten.</returns>
+        public static VISIVector transformVectorFromAbsToZielWorkplane(VISIVector vectorAbsolut, VISIWorkPlane zielArbeitsebene)
+        {
+            VISIMatrix wm, iwm;
+            wm = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
+            iwm = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
+            zielArbeitsebene.WorkPlaneWorld(out wm, out iwm);
+            VISIVector outVector = transformiereVektorMitMatrix(vectorAbsolut, wm);
+            return outVector;
+        }
+
+
+        //**************************************************************************************
+        /// <summary>
+        ///     Die Funktion transformiert den gegebenen 3D Vektor von der aktuellen Arbeitsebene  in den absolut Koordinaten.
+        /// </summary>
+        /// <param name="vectorRelative">Der 3D Vektor in relative Koordinaten zur aktuellen Arbeitsebene</param>
+        /// <returns> Der 3D Vektor in absoluten Koordinaten.</returns>
+        public static VISIVector transformVectorFromAktuellToAbs(VISIVector vectorRelative)
+        {
+            VISIWorkPlane kam_DefaultArbeitsebene = (VISIWorkPlane)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("B3E7D5B2-CD22-11D0-BB1E-00A0C928B99F")));
+            kam_DefaultArbeitsebene.GetDefault();
+            return transformVectorFromZielWorkplaneToAbs(vectorRelative, kam_DefaultArbeitsebene);
+        }
+
+        //****************************************
+        /// <summary>
+        ///     Die Funktion transformiert den gegebenen 3D Vektor von der gegebenen Arbeitsebene in den absolut Koordinaten.
+        /// </summary>
+        /// <param name="vectorRelative">Der 3D Vektor in relative Koordinaten zur aktuellen Arbeitsebene</param>
+        /// /// <param name="ausgangsArbeitsebene">Die gegebene Ausgangsarbeitsebene</param>
+        /// <returns> Der 3D Vektor in absoluten Koordinaten.</returns>
+        public static VISIVector transformVectorFromZielWorkplaneToAbs(VISIVector vectorRelative, VISIWorkPlane ausgangsArbeitsebene)
+        {
+            VISIMatrix wm, iwm;
+            wm = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
+            iwm = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
+            ausgangsArbeitsebene.WorkPlaneWorld(out wm, out iwm);
+            VISIVector outVector = transformiereVektorMitMatrix(vectorRelative, iwm);
+            return outVector;
+        }
+
+        //*************************************************************************************
+
+        /// <summary>
+        ///     Die Funktion transformiert den gegebenen 3D Punkt von 3D absolut in 3D mit Start in die aktuelle Arbeitsebene.
+        ///     Die Transformation findet statt als vom VISIPoint ein VISIElement erzeugt wird, Matrix draufgesetzt und mittels ApplyMatrix 
+        ///     eine Multiplikation erfolgt und daraus wiede3r ein VISIPoint erstellt wird.
+        /// </summary>
+        /// <param name="pointAbsolut">Der 3D Punkt in absoluten Koordinaten</param>
+        /// <returns> Der 3D Punkt in den aktuellen Arbeitsebenen Koordinaten.</returns>
+        public static VISIPoint transformPunktFromAbsToAktuell(VISIPoint pointAbsolut)
+        {
+            VISIWorkPlane kam_DefaultArbeitsebene = (VISIWorkPlane)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("B3E7D5B2-CD22-11D0-BB1E-00A0C928B99F")));
+            kam_DefaultArbeitsebene.GetDefault();
+            return transformPunktFromAbsToZielWorkplane(pointAbsolut, kam_DefaultArbeitsebene);
+        }
+
+        //*************************************************************************************
+        /// <summary>
+        ///     Die Funktion transformiert den gegebenen 3D Punkt von absolut in eine gegebene Zielarbeitsebene.
+        /// </summary>
+        /// <param name="pointAbsolut">Der 3D Vektor in absoluten Koordinaten</param>
+        /// <param name="zielArbeitsebene">Die gegebene Zielarbeitsebene</param>
+        /// <returns> Der 3D Vektor in den gegebenen Arbeitsebenen Koordinaten.</returns>
+        public static VISIPoint transformPunktFromAbsToZielWorkplane(VISIPoint pointAbsolut, VISIWorkPlane zielArbeitsebene)
+        {
+            VISIMatrix wm, iwm;
+            wm = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
+            iwm = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
+            zielArbeitsebene.WorkPlaneWorld(out wm, out iwm);
+            VISIPoint outPoint = transformierePunktMitMatrix(pointAbsolut, wm);
+            return outPoint;
+        }
+
+
+        //**************************************************************************************
+        /// <summary>
+        ///     Die Funktion transformiert den gegebenen 3D Punkt von der aktuellen Arbeitsebene  in den absolut Koordinaten.
+        /// </summary>
+        /// <param name="pointRelative">Der 3D Vektor in relative Koordinaten zur aktuellen Arbeitsebene</param>
+        /// <returns> Der 3D Vektor in absoluten Koordinaten.</returns>
+        public static VISIPoint transformPunktFromAktuellToAbs(VISIPoint pointRelative)
+        {
+            VISIWorkPlane kam_DefaultArbeitsebene = (VISIWorkPlane)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("B3E7D5B2-CD22-11D0-BB1E-00A0C928B99F")));
+            kam_DefaultArbeitsebene.GetDefault();
+            return transformPunktFromZielWorkplaneToAbs(pointRelative, kam_DefaultArbeitsebene);
+        }
+
+        //****************************************
+        /// <summary>
+        ///     Die Funktion transformiert den gegebenen 3D Punkt von der gegebenen Arbeitsebene in den absolut Koordinaten.
+        /// </summary>
+        /// <param name="pointRelative">Der 3D Vektor in relative Koordinaten zur aktuellen Arbeitsebene</param>
+        /// /// <param name="ausgangsArbeitsebene">Die gegebene Ausgangsarbeitsebene</param>
+        /// <returns> Der 3D Vektor in absoluten Koordinaten.</returns>
+        public static VISIPoint transformPunktFromZielWorkplaneToAbs(VISIPoint pointRelative, VISIWorkPlane ausgangsArbeitsebene)
+        {
+            VISIMatrix wm, iwm;
+            wm = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
+            iwm = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
+            ausgangsArbeitsebene.WorkPlaneWorld(out wm, out iwm);
+            VISIPoint outPoint = transformierePunktMitMatrix(pointRelative, iwm);
+            return outPoint;
+        }
+
+        //*****************************************
+        /// <summary>
+        /// Funktion transformierd den Vektor mit der gegebenen Transformationsmatrix
+        /// </summary>
+        /// <param name="ausgangsVektor"> Der Ausgangsvektor</param>
+        /// <param name="transformationsMatrix">Die gegebene Transformationsmatrix</param>
+        /// <returns> Der neue transformierte Vektor aus alten Vektor und Matrix.</returns>
+        public static VISIVector transformiereVektorMitMatrix(VISIVector ausgangsVektor, VISIMatrix transformationsMatrix)
+        {
+            VISIVector createdVector = (VISIVector)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("E0E6B665-2E4D-11D0-8C71-00AA0048E5CC")));
+            createdVector.Put(ausgangsVektor.CX, ausgangsVektor.CY, ausgangsVektor.CZ);
+            transformationsMatrix.TransformVector(createdVector);
+            return createdVector;
+        }
+
+        //********************************
+        /// <summary>
+        /// Funktion transformierd den VISIPoint mit der gegebenen Transformationsmatrix über Element
+        /// </summary>
+        /// <param name="ausgangsPunkt"> Der Ausgangspunkt</param>
+        /// <param name="transformationsMatrix">Die gegebene Transformationsmatrix</param>
+        /// <returns> Der neue transformierte Punkt aus alten Vektor und Matrix.</returns>
+        public static VISIPoint transformierePunktMitMatrix(VISIPoint ausgangsPunkt, VISIMatrix transformationsMatrix)
+        {
+            VISIElement firstElement = (VISIElement)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("E0E6B667-2E4D-11D0-8C71-00AA0048E5CC")));
+            firstElement.Type = 1;
+            firstElement.Data = ausgangsPunkt;
+            firstElement.WorkMatrix = transformationsMatrix;
+            firstElement.ApplyMatrix();
+
+            VISIPoint createdPoint = (VISIPoint)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("D2735300-2DAE-11D0-8C70-00AA0048E5CC")));
+            createdPoint.Put(firstElement.Data.X, firstElement.Data.Y, firstElement.Data.Z);
+            return createdPoint;
+        }
+
+
+
+
+    }
+
+}

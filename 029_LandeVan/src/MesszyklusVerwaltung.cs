@@ -1,0 +1,24 @@
+using DatenModell;
+using ZENLELIN.BaseGeo;
+using ZENLELIN.BaseGeo._2D;
+using ZENLELIN.BaseGeo._3D;
+using ZENLELIN.Utility;
+using ZENLELIN.Utility.Datenmodell_VISI;
+using ZENLELIN.Utility.WindowsControlExtensions;
+using System.Windows.Controls;
+using System.Windows.Forms;
+using LandeVan.Modell;
+using LandeVan.VisiImpl;
+
+namespace LandeVan
+{
+    public delegate void AktiviereVisiWorkplane(WorkPlaneKomponente komponente);
+
+    internal interface IMessZyklusVerwaltung
+    {
+        void erzeugeContextMenuItems(ItemsControl contextMenu);
+        void setPickerDF_Schnellselektion(bool aktiv);
+        Modell.Operation holeNullPunktAusTabelle();
+        AktiviereVisiWorkplane MyAktiviereVisiWorkplane { set; }
+    }
+}
