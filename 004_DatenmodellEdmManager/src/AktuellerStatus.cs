@@ -6,6 +6,7 @@ namespace Datenmodell_EdmManager
         InArbeit = 2,
         Erledigt = 3,
         Unterbrochen = 4,
-        Nacharbeit = 5
+        Nacharbeit = 5,
+        ImWerkzeugkasten = 6
     }
 }

@@ -30,7 +30,7 @@ namespace Datenmodell_EdmManager
                 }
                 catch (Exception e)
                 {
-                    MessageBox.Show("DB nicht gelesen! FileNameDB: " + FileNameDB
+                    System.Windows.Forms.MessageBox.Show("DB nicht gelesen! FileNameDB: " + FileNameDB
                         + Environment.NewLine + e.Message);
                     this.ProjektListe = new List<Projekt>();
                 }

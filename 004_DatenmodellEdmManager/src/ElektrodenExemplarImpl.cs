@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using Datenmodell_EdmManager.Interfaces.Exportierbar;
 using Datenmodell_EdmManager.UnterSchnittstellen;
 
 namespace Datenmodell_EdmManager

@@ -1,5 +1,4 @@
 using System.Windows;
-using Datenmodell_EdmManager.Interfaces.Exportierbar;
 
 namespace Datenmodell_EdmManager
 {

@@ -335,11 +335,11 @@ namespace ZENLELIN.BaseGeo
             get
             {
                 Matrix4 ret = this.Clone();
-                ret.setValue(3, 0, 0);
-                ret.setValue(3, 1, 0);
-                ret.setValue(3, 2, 0);
+                ret.setValue(0, 3, 0);
+                ret.setValue(1, 3, 0);
+                ret.setValue(2, 3, 0);
 
-                ret.setValue(3, 1, 1);
+                ret.setValue(3, 3, 1);
                 return ret;
             }
         }

@@ -71,7 +71,7 @@ namespace ZENLELIN.Utility
         /// <param name="d2">2. zu prüfende Double</param>
         /// <param name="AnzahlStellen">Anzahl der berücksichtigten Stellen nach dem Komma</param>
         /// <returns></returns>
-        public static bool sindDoubleGleichMitToleranz(double d1, double d2, int AnzahlStellen)
+        public static bool sindDoubleGleichMitToleranz(this double d1, double d2, int AnzahlStellen)
         {
             d1 = System.Math.Round(d1, AnzahlStellen);
             d2 = System.Math.Round(d2, AnzahlStellen);

@@ -120,6 +120,42 @@ namespace ZENLELIN.Utility
         }
 
         /// <summary>
+        /// Deserializes all Fields of a static class from a XmlReader
+        /// </summary>
+        /// <param name="staticClass">static type to be deserialized</param>
+        /// <param name="xmlReader">XmlReader to read from</param>
+        private static void Deserialize(Type staticClass, XmlReader xmlReader)
+        {
+            xmlReader.MoveToContent();
+            if (xmlReader.IsEmptyElement)
+            {
+                return;
+            }
+            xmlReader.ReadStartElement(staticClass.Name);
+
+            while (xmlReader.MoveToContent() == XmlNodeType.Element)
+            {
+                FieldInfo field = staticClass.GetField(xmlReader.Name, BindingFlags.Static | BindingFlags.Public);
+                if (field == null || field.IsNotSerialized || field.IsInitOnly || field.IsLiteral)
+                {
+                    xmlReader.Skip();
+                    continue;
+                }
+
+                Type type = field.FieldType;
+                if (type.GetInterface("IDictionary") != null || type.GetInterface("IList") != null)
+                {
+                    field.SetValue(null, Deserialize(field.Name, type, xmlReader));
+                }
+                else
+                {
+                    TypeConverter tcDest = TypeDescriptor.GetConverter(type);
+                    field.SetValue(null, tcDest.ConvertFromString(xmlReader.ReadElementContentAsString()));
+                }
+            }
+        }
+
+        /// <summary>
         /// Serializes generic object, e.g. Lists and Dictionaries
         /// </summary>
         /// <param name="name">Element Name</param>

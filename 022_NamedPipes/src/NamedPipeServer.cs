@@ -90,10 +90,11 @@ namespace NamedPipes
         /// </summary>
         public void stop()
         {
+            running = false;
             cts.Cancel();
             try
             {
-                mytask.Wait(5000, token);
+                mytask.Wait(5000);
             }
             catch (Exception)
             {
@@ -125,8 +126,16 @@ namespace NamedPipes
         {
             NamedPipeServerStream pipeStream = new NamedPipeServerStream(Config.PipeName, PipeDirection.InOut, 254);
 
-            // Wait for a client to connect
-            pipeStream.WaitForConnection();
+            // Wait for a client to connect, until the server is stopped
+            try
+            {
+                pipeStream.WaitForConnectionAsync(token).Wait();
+            }
+            catch (AggregateException)
+            {
+                pipeStream.Dispose();
+                return;
+            }
 
             Thread t = new Thread(new ParameterizedThreadStart(handleClient));
             t.Start(pipeStream);

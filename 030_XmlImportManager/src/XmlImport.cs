@@ -147,7 +147,7 @@ namespace XmlImportManager
                         throw new ApplicationException("DICT-Bennenung ungültig oder Importdatei enthält mehr als ein Projekt");
                     case 1:
                         //Dict_Workpiece
-                        if (currentPlate == null)
+                        if (vorgegebenePlatte == null)
                         {
                             //kommt einmal von außen mit Platte oder einmal ohne Platte, nämlich falls normaler Import für ein ganzes Projekt
                             List<Datei> zugehörigeDateien = new List<Datei>();

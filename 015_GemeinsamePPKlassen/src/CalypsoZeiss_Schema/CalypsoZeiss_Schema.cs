@@ -29,6 +29,20 @@ namespace GemeinsamePP_Klassen.CalypsoZeiss_Schema
         public string TertiaryZ = String.Empty;
     }
 
+    [Serializable]
+    public class BaseSystem
+    {
+        [XmlElement]
+        public string Name = String.Empty;
+    }
+
+    [Serializable]
+    public class ConverterTemplate
+    {
+        [XmlElement]
+        public string Name = String.Empty;
+    }
+
     public static class Constants
     {
         public static readonly double Epsilon = 1e-9;
