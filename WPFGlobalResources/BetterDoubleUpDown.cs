@@ -8,7 +8,7 @@ using Xceed.Wpf.Toolkit;
  * auf die Textauswahl und die Cursorposition.
  */
 
-namespace vCheckTabProjekt
+namespace WPFGlobalResources
 {
 	public class BetterDoubleUpDown : DoubleUpDown
 	{
