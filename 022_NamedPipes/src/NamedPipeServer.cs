@@ -94,6 +94,11 @@ namespace NamedPipes
             cts.Cancel();
             try
             {
+                // die Schleife wartet auf den nächsten Client: ein letzter Client weckt sie
+                using (NamedPipeClientStream wecker = new NamedPipeClientStream(Config.PipeName))
+                {
+                    wecker.Connect(1000);
+                }
                 mytask.Wait(5000);
             }
             catch (Exception)
@@ -126,13 +131,11 @@ namespace NamedPipes
         {
             NamedPipeServerStream pipeStream = new NamedPipeServerStream(Config.PipeName, PipeDirection.InOut, 254);
 
-            // Wait for a client to connect, until the server is stopped
-            try
+            // Wait for a client to connect
+            pipeStream.WaitForConnection();
+            if (!running)
             {
-                pipeStream.WaitForConnectionAsync(token).Wait();
-            }
-            catch (AggregateException)
-            {
+                // von stop() zum Beenden geweckt
                 pipeStream.Dispose();
                 return;
             }
