@@ -1,0 +1,24 @@
+using System;
+using System.Windows;
+
+namespace MainApplication
+{
+    /// <summary>
+    /// Hauptfenster, das die Tabs der Suite in einem TabControl zeigt
+    /// </summary>
+    public partial class VisiDockedMainWindow : Window
+    {
+        public bool _isClosed;
+
+        public VisiDockedMainWindow()
+        {
+            InitializeComponent();
+        }
+
+        protected override void OnClosed(EventArgs e)
+        {
+            base.OnClosed(e);
+            _isClosed = true;
+        }
+    }
+}
