@@ -37,25 +37,25 @@ namespace MessenPP
                 string zeile = pointIndex.ToString("D2");
 
                 // X-Ausgabe
-                zeile += " " + string.Format("{0:0.0000}", p.X_FlächenPunktRelInMillimeter.ToString(format));
+                zeile += " " + string.Format(format, "{0:0.0000}", p.X_FlächenPunktRelInMillimeter);
 
                 // Y-Ausgabe
-                zeile += " " + string.Format("{0:0.0000}", p.Y_FlächenPunktRelInMillimeter.ToString(format));
+                zeile += " " + string.Format(format, "{0:0.0000}", p.Y_FlächenPunktRelInMillimeter);
 
                 // Z-Ausgabe
-                zeile += " " + string.Format("{0:0.0000}", p.Z_FlächenPunktRelInMillimeter.ToString(format));
+                zeile += " " + string.Format(format, "{0:0.0000}", p.Z_FlächenPunktRelInMillimeter);
 
                 // I-X-Ausgabe
-                zeile += " " + string.Format("{0:0.0000}", p.X_NormVector_Rel.ToString(format));
+                zeile += " " + string.Format(format, "{0:0.0000}", p.X_NormVector_Rel);
 
                 // I-Y-Ausgabe
-                zeile += " " + string.Format("{0:0.0000}", p.Y_NormVector_Rel.ToString(format));
+                zeile += " " + string.Format(format, "{0:0.0000}", p.Y_NormVector_Rel);
 
                 // I-Z-Ausgabe
-                zeile += " " + string.Format("{0:0.0000}", p.Z_NormVector_Rel.ToString(format));
+                zeile += " " + string.Format(format, "{0:0.0000}", p.Z_NormVector_Rel);
 
                 // TaserRadius-Ausgabe
-                zeile += " " + string.Format("{0:0.0000}", p.CurrentTaster.Tasterradius_in_mm.ToString(format));
+                zeile += " " + string.Format(format, "{0:0.0000}", p.CurrentTaster.Tasterradius_in_mm);
 
                 // Aktiver Taster-Ausgabe
                 zeile += " " + p.CurrentTaster.TasterName.ToString();

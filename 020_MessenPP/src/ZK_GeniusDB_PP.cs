@@ -4,6 +4,7 @@ using System.Linq;
 using MessenPP.ZK;
 using GemeinsamePP_Klassen.ZK_Schema;
 using GemeinsamePP_Klassen;
+using ZK_Schema = GemeinsamePP_Klassen.ZK_Schema;
 using VISICAD;
 using ZENLELIN.Utility;
 
@@ -298,7 +299,7 @@ namespace MessenPP
                 tmpQMPoint.VectorZ = (float)Math.Round(tmpMesspunkt.Z_NormVector_Rel, 4);
 
                 tmpQMPoint.Stylus = tmpMesspunkt.CurrentTaster.TasterName;
-                tmpQMPoint.Stylus = ZKDaten.gewählteTasterTip;
+                tmpQMPoint.Tip = ZKDaten.gewählteTasterTip;
 
 
                 tmpQMPoint.TolMin = (float)Math.Round(tmpMesspunkt.MyTolerance.ToleranzMin, 4);

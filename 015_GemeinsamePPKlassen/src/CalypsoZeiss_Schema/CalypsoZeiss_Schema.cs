@@ -286,7 +286,12 @@ namespace GemeinsamePP_Klassen.CalypsoZeiss_Schema
         /// <summary>
         /// Curve CNC movement
         /// </summary>
-        Curve
+        Curve,
+
+        /// <summary>
+        /// Contact measuring points
+        /// </summary>
+        Contact
     }
 
     [Serializable]

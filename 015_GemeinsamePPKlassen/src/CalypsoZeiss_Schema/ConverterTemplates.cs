@@ -6,6 +6,7 @@ namespace GemeinsamePP_Klassen.CalypsoZeiss_Schema
     {
         PointsFromXML_ZEISS_Preset,
         PointsFromXML_ZEISS_Quality,
-        PointsFromXML_ZEISS_PresetQuality
+        PointsFromXML_ZEISS_PresetQuality,
+        IT_ConverterTemplates
     }
 }

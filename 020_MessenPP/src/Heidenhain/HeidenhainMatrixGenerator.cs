@@ -1,4 +1,3 @@
-using MessenPP.Dialoge;
 using System;
 using System.Collections.Generic;
 using System.Globalization;

@@ -1,0 +1,7 @@
+namespace MessenPP
+{
+    public interface IPP
+    {
+        void export(string filename, DatenModell.MessProjekt data);
+    }
+}
