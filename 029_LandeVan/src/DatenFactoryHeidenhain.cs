@@ -446,7 +446,7 @@ namespace LandeVan
     private DatenTchProbe408 erzeugeDatenTP408_NuteInnen(MessWerkzeug messTool, WorkPlaneKomponente myWorkplane)
     {
       DatenTchProbe408 data = new DatenTchProbe408(currentAnfahrweg);
-      MesspunktVisi[] mpArray = myPicker.PickPunkteGeprüft_RechteckNut_MittigGegenüber(messTool.myTaster, 2);
+      MesspunktVisi[] mpArray = myPicker.PickPunkteGeprüft_RechteckNut_MittigGegenüber(messTool.myTaster, 2, false);
 
       data.Messpunkte = mpArray.ToList();
 
@@ -512,7 +512,7 @@ namespace LandeVan
     private DatenTchProbe409 erzeugeDatenTP409_NuteAussen(MessWerkzeug messTool, WorkPlaneKomponente myWorkplane)
     {
       DatenTchProbe409 data = new DatenTchProbe409(currentAnfahrweg);
-      MesspunktVisi[] mpArray = myPicker.PickPunkteGeprüft_RechteckNut_MittigGegenüber(messTool.myTaster, 2);
+      MesspunktVisi[] mpArray = myPicker.PickPunkteGeprüft_RechteckNut_MittigGegenüber(messTool.myTaster, 2, true);
 
       data.Messpunkte = mpArray.ToList();
       data.SichereHoehe = Math.Ceiling(mpArray[0].Werkstueck.Zmax) + currentSicherheitsAbstand;
@@ -572,7 +572,7 @@ namespace LandeVan
     private DatenTchProbe411 erzeugeDatenTP411_RechteckAussen(MessWerkzeug messTool, WorkPlaneKomponente myWorkplane)
     {
       DatenTchProbe411 data = new DatenTchProbe411(currentAnfahrweg);
-      var MesspunkteArray = myPicker.PickPunkteGeprüft_RechteckNut_MittigGegenüber(messTool.myTaster, 4);
+      var MesspunkteArray = myPicker.PickPunkteGeprüft_RechteckNut_MittigGegenüber(messTool.myTaster, 4, true);
 
       data.Messpunkte = MesspunkteArray.ToList();
       data.SichereHoehe = Math.Ceiling(MesspunkteArray[0].Werkstueck.Zmax) + currentSicherheitsAbstand;
@@ -999,7 +999,7 @@ namespace LandeVan
     private DatenTchProbe424 erzeugeDatenTP424_RechteckAussen(MessWerkzeug messTool)
     {
       DatenTchProbe424 data = new DatenTchProbe424(currentAnfahrweg);
-      MesspunktVisi[] MesspunkteArray = myPicker.PickPunkteGeprüft_RechteckNut_MittigGegenüber(messTool.myTaster, 4);
+      MesspunktVisi[] MesspunkteArray = myPicker.PickPunkteGeprüft_RechteckNut_MittigGegenüber(messTool.myTaster, 4, true);
 
       data.Messpunkte = MesspunkteArray.ToList();
       data.SichereHoehe = Math.Ceiling(MesspunkteArray[0].Werkstueck.Zmax) + currentSicherheitsAbstand;
@@ -1026,7 +1026,7 @@ namespace LandeVan
     private DatenTchProbe425 erzeugeDatenTP425_BreiteInnen(MessWerkzeug messTool)
     {
       DatenTchProbe425 data = new DatenTchProbe425(currentAnfahrweg);
-      MesspunktVisi[] MesspunkteArray = myPicker.PickPunkteGeprüft_RechteckNut_ErzeugeTaster(messTool.myTaster, 2);
+      MesspunktVisi[] MesspunkteArray = myPicker.PickPunkteGeprüft_RechteckNut_ErzeugeTaster(messTool.myTaster, 2, true);
 
       data.Messpunkte = MesspunkteArray.ToList();
       data.SichereHoehe = Math.Ceiling(MesspunkteArray[0].Werkstueck.Zmax) + currentSicherheitsAbstand;

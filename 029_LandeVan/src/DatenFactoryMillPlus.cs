@@ -574,7 +574,7 @@ namespace LandeVan
             {
                 datenG628.I5 = (1);
                 datenG628.X1 = (centerPoint.X * 1000);
-                datenG628.Y1 = (centerPoint.Z * 1000);
+                datenG628.Y1 = (centerPoint.Y * 1000);
                 datenG628.Z1 = 0;
             }
 
@@ -614,7 +614,7 @@ namespace LandeVan
             {
                 datenG629.I5 = (1);
                 datenG629.X1 = (centerPoint.X * 1000);
-                datenG629.Y1 = (centerPoint.Z * 1000);
+                datenG629.Y1 = (centerPoint.Y * 1000);
                 datenG629.Z1 = 0;
             }
 

@@ -4,10 +4,7 @@ using System;
 using System.Linq;
 using LandeVan.DatenImpl;
 using LandeVan.Modell;
-using LandeVan.ViewModels;
-using LandeVan.Views;
 using VISICAD;
-using ZENLELIN.Utility.Math_Utility;
 
 namespace LandeVan
 {

@@ -246,7 +246,7 @@ namespace LandeVan
       {
          System.Windows.Controls.MenuItem myItem = sender as System.Windows.Controls.MenuItem;
          //Werkzeug für die Messoperation  mit dem aktuellem Taster
-         Modell.MessWerkzeug myUsedTool = new Modell.MessWerkzeug(myProjekt.AktuellerTaster, ZENLELIN.Utility.Datenmodell_VISI.MyVisiObjects.MyApp, Modell.PPS.Sinumerik);
+         Modell.MessWerkzeug myUsedTool = new Modell.MessWerkzeug(myProjekt.AktuellerTaster, Modell.PPS.Sinumerik);
 
          Modell.WorkPlaneKomponente ausgewählterWorkplane = Modell.OpHilfsMethoden.getWorkplaneFromMenuItem(myMainTreeView);
 

@@ -1,14 +1,10 @@
 using DatenModell;
 using ZENLELIN.BaseGeo;
-using ZENLELIN.BaseGeo._2D;
-using ZENLELIN.BaseGeo._3D;
 using ZENLELIN.Utility;
 using ZENLELIN.Utility.Datenmodell_VISI;
-using ZENLELIN.Utility.WindowsControlExtensions;
 using System.Windows.Controls;
 using System.Windows.Forms;
 using LandeVan.Modell;
-using LandeVan.VisiImpl;
 
 namespace LandeVan
 {

@@ -994,7 +994,7 @@ namespace LandeVan
                 line += ",";
                 line += Config.globalConfigProbeSinumerik.RA_Korrekturziel_DrehungRundachse + ",";//irrelevant bei ohne Rundachse!
                 line += mydaten.S_PRNUM + ",";
-                line += mydaten.S_SETV.ToString(nbfi) + ",";
+                line += mydaten.S_SETVAL.ToString(nbfi) + ",";
                 line += mydaten.S_STA1.ToString(nbfi) + ",";
                 line += ",";//_STA2
                 line += mydaten.S_FA.ToString(nbfi) + ",";

@@ -6,7 +6,6 @@ using System;
 using System.Data;
 using System.Linq;
 using System.Windows.Forms;
-using Visi2013CadLib;
 using static ZENLELIN.Utility.Datenmodell_VISI.Picker;
 
 namespace LandeVan

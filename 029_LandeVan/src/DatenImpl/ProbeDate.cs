@@ -1,7 +1,6 @@
 using DatenModell;
 using GlobalConfiguration;
 using ZENLELIN.BaseGeo;
-using ZENLELIN.BaseGeo._2D;
 using System.Collections.Generic;
 using LandeVan.Config;
 

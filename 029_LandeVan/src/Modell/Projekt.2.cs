@@ -9,5 +9,5 @@ namespace LandeVan.Modell
         void AddZeile(string dieZeile);
     }
     public enum VorlagenArt { ProjektHeader, ProjektFooter, ToolCall, Rückstellung, Plane5Achs, Plane3Achs, ZyklenHeader, ZyklenFooter, PGMCall }
-    public enum PPS { Heidenhain, Sinumerik, MillPlus }
+    public enum PPS { Heidenhain, Sinumerik, MillPlus, Alle }
 }

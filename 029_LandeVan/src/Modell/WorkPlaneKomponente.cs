@@ -307,7 +307,7 @@ namespace LandeVan.Modell
 
                 if(!multiAxis)
                 {
-                    if (A != 0.0.ToString("F6", nbfi) || B != 0.0.ToString("F6", nbfi))
+                    if (A != 0.0.ToString(nbfi) || B != 0.0.ToString(nbfi))
                     {
                         fertigList.Add("; Arbeitsebene in 3-Achs ungültig, nur Drehung um Z verwendet!");
                     }
@@ -337,11 +337,11 @@ namespace LandeVan.Modell
 
                     if (itemOBjekt.Contains("#A") && itemOBjekt.Contains("#B") && itemOBjekt.Contains("#C"))
                     {
-                        if(A==0.0.ToString("F6", nbfi))
+                        if(A==0.0.ToString(nbfi))
                         {
-                            if (B == 0.0.ToString("F6", nbfi))
+                            if (B == 0.0.ToString(nbfi))
                             {
-                                if (C == 0.0.ToString("F6", nbfi))
+                                if (C == 0.0.ToString(nbfi))
                                 {
                                     continue;
                                 }
@@ -362,14 +362,14 @@ namespace LandeVan.Modell
                     }
                     if (itemOBjekt.Contains("#_B4"))
                     {
-                        if(eineZeilef != 0.0.ToString("F6", nbfi))
+                        if(eineZeilef != 0.0.ToString(nbfi))
                         {
                             itemOBjekt = tauscheStringWerte(itemOBjekt, "#_B4", eineZeilef);
                             if(multiAxis)
                             {
-                                if (A == 0.0.ToString("F6", nbfi))
+                                if (A == 0.0.ToString(nbfi))
                                 {
-                                    if (B == 0.0.ToString("F6", nbfi))
+                                    if (B == 0.0.ToString(nbfi))
                                     {
                                         rotationB4_isUsed = false;
                                         itemOBjekt = "; alternativ zu 'G7': " + itemOBjekt;
@@ -675,7 +675,7 @@ namespace LandeVan.Modell
             System.Windows.Controls.TreeViewItem machinenBezeichnung = new System.Windows.Controls.TreeViewItem();
 
             machinenBezeichnung.Header = myProjekt.MachineFullName;
-            machinenBezeichnung.Tag = new DatenModell.Machine();
+            machinenBezeichnung.Tag = new Machine();
 
             machinenBezeichnung.FontFamily = new System.Windows.Media.FontFamily("Arial");
             machinenBezeichnung.FontSize = 12;
