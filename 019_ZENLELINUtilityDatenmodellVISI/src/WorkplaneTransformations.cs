@@ -13,7 +13,7 @@ namespace ZENLELIN.Utility.Datenmodell_VISI
         /// <returns> Der 3D Vektor in den aktuellen Arbeitsebenen Koordinaten.</returns>
         public static VISIVector transformVectorFromAbsToAktuell(VISIVector vectorAbsolut)
         {
-            VISIWorkPlane kam_DefaultArbeitsebene = (VISIWorkPlane)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("B3E7D5B2-CD22-11D0-BB1E-00A0C928B99F")));
+            VISIWorkPlane kam_DefaultArbeitsebene = new VISIWorkPlane();
             kam_DefaultArbeitsebene.GetDefault();
 
             return transformVectorFromAbsToZielWorkplane(vectorAbsolut, kam_DefaultArbeitsebene);
@@ -29,8 +29,8 @@ namespace ZENLELIN.Utility.Datenmodell_VISI
         public static VISIVector transformVectorFromAbsToZielWorkplane(VISIVector vectorAbsolut, VISIWorkPlane zielArbeitsebene)
         {
             VISIMatrix wm, iwm;
-            wm = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
-            iwm = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
+            wm = new VISIMatrix();
+            iwm = new VISIMatrix();
             zielArbeitsebene.WorkPlaneWorld(out wm, out iwm);
             VISIVector outVector = transformiereVektorMitMatrix(vectorAbsolut, wm);
             return outVector;
@@ -45,7 +45,7 @@ namespace ZENLELIN.Utility.Datenmodell_VISI
         /// <returns> Der 3D Vektor in absoluten Koordinaten.</returns>
         public static VISIVector transformVectorFromAktuellToAbs(VISIVector vectorRelative)
         {
-            VISIWorkPlane kam_DefaultArbeitsebene = (VISIWorkPlane)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("B3E7D5B2-CD22-11D0-BB1E-00A0C928B99F")));
+            VISIWorkPlane kam_DefaultArbeitsebene = new VISIWorkPlane();
             kam_DefaultArbeitsebene.GetDefault();
             return transformVectorFromZielWorkplaneToAbs(vectorRelative, kam_DefaultArbeitsebene);
         }
@@ -60,8 +60,8 @@ namespace ZENLELIN.Utility.Datenmodell_VISI
         public static VISIVector transformVectorFromZielWorkplaneToAbs(VISIVector vectorRelative, VISIWorkPlane ausgangsArbeitsebene)
         {
             VISIMatrix wm, iwm;
-            wm = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
-            iwm = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
+            wm = new VISIMatrix();
+            iwm = new VISIMatrix();
             ausgangsArbeitsebene.WorkPlaneWorld(out wm, out iwm);
             VISIVector outVector = transformiereVektorMitMatrix(vectorRelative, iwm);
             return outVector;
@@ -78,7 +78,7 @@ namespace ZENLELIN.Utility.Datenmodell_VISI
         /// <returns> Der 3D Punkt in den aktuellen Arbeitsebenen Koordinaten.</returns>
         public static VISIPoint transformPunktFromAbsToAktuell(VISIPoint pointAbsolut)
         {
-            VISIWorkPlane kam_DefaultArbeitsebene = (VISIWorkPlane)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("B3E7D5B2-CD22-11D0-BB1E-00A0C928B99F")));
+            VISIWorkPlane kam_DefaultArbeitsebene = new VISIWorkPlane();
             kam_DefaultArbeitsebene.GetDefault();
             return transformPunktFromAbsToZielWorkplane(pointAbsolut, kam_DefaultArbeitsebene);
         }
@@ -93,8 +93,8 @@ namespace ZENLELIN.Utility.Datenmodell_VISI
         public static VISIPoint transformPunktFromAbsToZielWorkplane(VISIPoint pointAbsolut, VISIWorkPlane zielArbeitsebene)
         {
             VISIMatrix wm, iwm;
-            wm = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
-            iwm = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
+            wm = new VISIMatrix();
+            iwm = new VISIMatrix();
             zielArbeitsebene.WorkPlaneWorld(out wm, out iwm);
             VISIPoint outPoint = transformierePunktMitMatrix(pointAbsolut, wm);
             return outPoint;
@@ -109,7 +109,7 @@ namespace ZENLELIN.Utility.Datenmodell_VISI
         /// <returns> Der 3D Vektor in absoluten Koordinaten.</returns>
         public static VISIPoint transformPunktFromAktuellToAbs(VISIPoint pointRelative)
         {
-            VISIWorkPlane kam_DefaultArbeitsebene = (VISIWorkPlane)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("B3E7D5B2-CD22-11D0-BB1E-00A0C928B99F")));
+            VISIWorkPlane kam_DefaultArbeitsebene = new VISIWorkPlane();
             kam_DefaultArbeitsebene.GetDefault();
             return transformPunktFromZielWorkplaneToAbs(pointRelative, kam_DefaultArbeitsebene);
         }
@@ -124,8 +124,8 @@ namespace ZENLELIN.Utility.Datenmodell_VISI
         public static VISIPoint transformPunktFromZielWorkplaneToAbs(VISIPoint pointRelative, VISIWorkPlane ausgangsArbeitsebene)
         {
             VISIMatrix wm, iwm;
-            wm = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
-            iwm = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
+            wm = new VISIMatrix();
+            iwm = new VISIMatrix();
             ausgangsArbeitsebene.WorkPlaneWorld(out wm, out iwm);
             VISIPoint outPoint = transformierePunktMitMatrix(pointRelative, iwm);
             return outPoint;
@@ -140,7 +140,7 @@ namespace ZENLELIN.Utility.Datenmodell_VISI
         /// <returns> Der neue transformierte Vektor aus alten Vektor und Matrix.</returns>
         public static VISIVector transformiereVektorMitMatrix(VISIVector ausgangsVektor, VISIMatrix transformationsMatrix)
         {
-            VISIVector createdVector = (VISIVector)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("E0E6B665-2E4D-11D0-8C71-00AA0048E5CC")));
+            VISIVector createdVector = new VISIVector();
             createdVector.Put(ausgangsVektor.CX, ausgangsVektor.CY, ausgangsVektor.CZ);
             transformationsMatrix.TransformVector(createdVector);
             return createdVector;
@@ -155,13 +155,13 @@ namespace ZENLELIN.Utility.Datenmodell_VISI
         /// <returns> Der neue transformierte Punkt aus alten Vektor und Matrix.</returns>
         public static VISIPoint transformierePunktMitMatrix(VISIPoint ausgangsPunkt, VISIMatrix transformationsMatrix)
         {
-            VISIElement firstElement = (VISIElement)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("E0E6B667-2E4D-11D0-8C71-00AA0048E5CC")));
+            VISIElement firstElement = new VISIElement();
             firstElement.Type = 1;
             firstElement.Data = ausgangsPunkt;
             firstElement.WorkMatrix = transformationsMatrix;
             firstElement.ApplyMatrix();
 
-            VISIPoint createdPoint = (VISIPoint)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("D2735300-2DAE-11D0-8C70-00AA0048E5CC")));
+            VISIPoint createdPoint = new VISIPoint();
             createdPoint.Put(firstElement.Data.X, firstElement.Data.Y, firstElement.Data.Z);
             return createdPoint;
         }

@@ -713,7 +713,7 @@ namespace vCheckTabProjekt
 
             bool presetUsed = false;
             List<DatenModell.MesspunktVisi> presetPunkteListe = new List<DatenModell.MesspunktVisi>();
-            VISIFace presetFace = (VISIFace)System.Activator.CreateInstance(System.Type.GetTypeFromCLSID(new Guid("78661A52-AA8B-11D0-BB05-00A0C928B99F")));
+            VISIFace presetFace = new VISIFace();
 
             //Messdialog einblenden
             PickPresetFaceDialog dlg = new PickPresetFaceDialog();
@@ -730,7 +730,7 @@ namespace vCheckTabProjekt
                             throw new Exception("Falsche Fläche gewählt. Für alle Preset-Punkte muss die gleiche Fläche verwendet werden.");
 
                         VISIVector vec = DatenModell.GeoFactory.berechneVektorAbs(nominalData);
-                        VISIWorkPlane VISIWP = (VISIWorkPlane)System.Activator.CreateInstance(System.Type.GetTypeFromCLSID(new Guid("B3E7D5B2-CD22-11D0-BB1E-00A0C928B99F")));
+                        VISIWorkPlane VISIWP = new VISIWorkPlane();
                         VISIWP.GetDefault();
 
                         var anfahrLaenge = MessP.MesspunktListe[0].Anfahrlaenge_mm + MessP.CurrentTaster.Tasterradius_in_mm;
@@ -940,7 +940,7 @@ namespace vCheckTabProjekt
 
             VISIPoint vMin;
             VISIPoint vMax;
-            VISIWorkPlane presetClampVWP = (VISIWorkPlane)System.Activator.CreateInstance(System.Type.GetTypeFromCLSID(new Guid("B3E7D5B2-CD22-11D0-BB1E-00A0C928B99F")));
+            VISIWorkPlane presetClampVWP = new VISIWorkPlane();
 
             //default workPlane entspricht VISI-Clamp
             presetClampVWP.GetDefault();
@@ -974,7 +974,7 @@ namespace vCheckTabProjekt
             if (string.IsNullOrEmpty(MessenPP.ZK.ZKDaten.UntermassListe[0]) || MessenPP.ZK.ZKDaten.UntermassListe[0] == "0")
                 MessenPP.ZK.ZKDaten.UntermassListe.AddRange(DatenModell.globalConfigZK_Preset.ListeUntermasse.ToList());
 
-            VISIWorkPlane presetClampVWP = (VISIWorkPlane)System.Activator.CreateInstance(System.Type.GetTypeFromCLSID(new Guid("B3E7D5B2-CD22-11D0-BB1E-00A0C928B99F")));
+            VISIWorkPlane presetClampVWP = new VISIWorkPlane();
             presetClampVWP.GetDefault();
 
             MessenPP.ZK.ZKDaten.gewähltesMaterial = ermittleElementMaterialName(data);
@@ -1051,7 +1051,7 @@ namespace vCheckTabProjekt
             data.Elektrodenbody.GetBodyID(ref solidID);
             if (solidID == -1) { throw new Exception(); }
 
-            VISIAssemblyManager VISIAsmMgr = (VISIAssemblyManager)System.Activator.CreateInstance(System.Type.GetTypeFromCLSID(new Guid("EB686665-6148-4FD8-9894-1A8696BF5473")));
+            VISIAssemblyManager VISIAsmMgr = new VISIAssemblyManager();
             VDC_AM_BODYTYPES element = VDC_AM_BODYTYPES.AM_BODY_OTHER;
             VISIAsmMgr.GetTypeBySolidEntity1(solidID, out element);
 
@@ -1067,7 +1067,7 @@ namespace vCheckTabProjekt
             data.Elektrodenbody.GetBodyID(ref solidID);
             if (solidID == -1) { throw new Exception(); }
 
-            VISIAssemblyManager VISIAsmMgr = (VISIAssemblyManager)System.Activator.CreateInstance(System.Type.GetTypeFromCLSID(new Guid("EB686665-6148-4FD8-9894-1A8696BF5473")));
+            VISIAssemblyManager VISIAsmMgr = new VISIAssemblyManager();
             List<string> uMaßListe = new List<string>();
 
             string finish = string.Empty;
@@ -1100,7 +1100,7 @@ namespace vCheckTabProjekt
             data.Elektrodenbody.GetBodyID(ref solidID);
             if (solidID == -1) { throw new Exception(); }
 
-            VISIAssemblyManager VISIAsmMgr = (VISIAssemblyManager)System.Activator.CreateInstance(System.Type.GetTypeFromCLSID(new Guid("EB686665-6148-4FD8-9894-1A8696BF5473")));
+            VISIAssemblyManager VISIAsmMgr = new VISIAssemblyManager();
             string name = "";
             VISIAsmMgr.GetValueBySolidEntity(solidID, VDC_AM_FIELDS.AM_DESCRIPTION, out name);
 
@@ -1113,7 +1113,7 @@ namespace vCheckTabProjekt
             data.Elektrodenbody.GetBodyID(ref solidID);
             if (solidID == -1) { throw new Exception(); }
 
-            VISIAssemblyManager VISIAsmMgr = (VISIAssemblyManager)System.Activator.CreateInstance(System.Type.GetTypeFromCLSID(new Guid("EB686665-6148-4FD8-9894-1A8696BF5473")));
+            VISIAssemblyManager VISIAsmMgr = new VISIAssemblyManager();
             string name = "";
             VISIAsmMgr.GetValueBySolidEntity(solidID, VDC_AM_FIELDS.AM_MATERIAL, out name);
 

@@ -161,7 +161,7 @@ namespace DatenModell.Utility
             MyVisiObjects.MyAppl.ResetBlankedEntities();
             myMessProjekt.Elektrodenbody = getGültigesWerkstück(MProjSurrogate);
             BlendeAllesAußerElektrodenbodyAus(myMessProjekt);
-            VISICAD.VISIWorkPlane erzeugungsWP = (VISICAD.VISIWorkPlane)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("B3E7D5B2-CD22-11D0-BB1E-00A0C928B99F")));
+            VISICAD.VISIWorkPlane erzeugungsWP = new VISICAD.VISIWorkPlane();
             erzeugungsWP.GetDefault();
             Werkstück myWerkstück = GeoFactory.getWerkstückBoxFromActualWP(myMessProjekt.Elektrodenbody);
             foreach (MessPunktSurrogate currentMP in MProjSurrogate.MesspunkteListe)
@@ -174,9 +174,9 @@ namespace DatenModell.Utility
                 ToolManager.ITaster passenderTaster = finde_passendenTaster(currentMP);
 
 
-                VISICAD.VISIPoint toolFootPoint = (VISICAD.VISIPoint)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("D2735300-2DAE-11D0-8C70-00AA0048E5CC")));
+                VISICAD.VISIPoint toolFootPoint = new VISICAD.VISIPoint();
                 toolFootPoint.Put(currentMP.Flächenpunkt_Abs.X, currentMP.Flächenpunkt_Abs.Y, currentMP.Flächenpunkt_Abs.Z);
-                VISICAD.VISIVector toolVector = (VISICAD.VISIVector)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("E0E6B665-2E4D-11D0-8C71-00AA0048E5CC")));
+                VISICAD.VISIVector toolVector = new VISICAD.VISIVector();
                 toolVector.Put(currentMP.Normalenvektor_Abs.CX, currentMP.Normalenvektor_Abs.CY, currentMP.Normalenvektor_Abs.CZ);
                 MesspunktVisi newMP = new MesspunktVisi(toolFootPoint, toolVector, passenderTaster, erzeugungsWP, currentMP.Anfahrlänge);
                 newMP.SicherheitsEbene = currentMP.Sicherheitsoffset;
@@ -212,7 +212,7 @@ namespace DatenModell.Utility
             myMessProjekt.Elektrodenbody = null;
             Werkstück myWerkstück = new Werkstück();
             myWerkstück.Zmax = MProjSurrogate.Werkstück_ZMax;
-            VISICAD.VISIWorkPlane erzeugungsWP = (VISICAD.VISIWorkPlane)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("B3E7D5B2-CD22-11D0-BB1E-00A0C928B99F")));
+            VISICAD.VISIWorkPlane erzeugungsWP = new VISICAD.VISIWorkPlane();
             erzeugungsWP.GetDefault();
             foreach (MessPunktSurrogate currentMP in MProjSurrogate.MesspunkteListe)
             {
@@ -221,9 +221,9 @@ namespace DatenModell.Utility
                 ToolManager.ITaster passenderTaster =  ToolManager.TasterMagazin.getStandardTaster();
                 passenderTaster.TasterName = currentMP.TasterName;
                 passenderTaster.Tasterradius_in_mm = currentMP.TasterRadius;
-                VISICAD.VISIPoint toolFootPoint = (VISICAD.VISIPoint)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("D2735300-2DAE-11D0-8C70-00AA0048E5CC")));
+                VISICAD.VISIPoint toolFootPoint = new VISICAD.VISIPoint();
                 toolFootPoint.Put(currentMP.Flächenpunkt_Abs.X, currentMP.Flächenpunkt_Abs.Y, currentMP.Flächenpunkt_Abs.Z);
-                VISICAD.VISIVector toolVector = (VISICAD.VISIVector)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("E0E6B665-2E4D-11D0-8C71-00AA0048E5CC")));
+                VISICAD.VISIVector toolVector = new VISICAD.VISIVector();
                 toolVector.Put(currentMP.Normalenvektor_Abs.CX, currentMP.Normalenvektor_Abs.CY, currentMP.Normalenvektor_Abs.CZ);
                 MesspunktVisi newMP = new MesspunktVisi(toolFootPoint, toolVector, passenderTaster, erzeugungsWP, currentMP.Anfahrlänge);
                 newMP.SicherheitsEbene = currentMP.Sicherheitsoffset;
@@ -235,9 +235,9 @@ namespace DatenModell.Utility
         }
         private static void BlendeAllesAußerElektrodenbodyAus(MessProjekt neuesMessProjekt)
         {
-            VISICAD.VISIList allCategorys = (VISICAD.VISIList)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("39980321-3291-11D0-8C76-00AA0048E5CC")));
+            VISICAD.VISIList allCategorys = new VISICAD.VISIList();
             allCategorys.Init(0, 2);
-            VISICAD.VISIList allTypes = (VISICAD.VISIList)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("39980321-3291-11D0-8C76-00AA0048E5CC")));
+            VISICAD.VISIList allTypes = new VISICAD.VISIList();
             allTypes.Init(1, 7);
             allTypes.AddItem(neuesMessProjekt.Elektrodenbody);
             MyVisiObjects.MyAppl.SetVisibleEntities(allCategorys, allTypes);
@@ -294,9 +294,9 @@ namespace DatenModell.Utility
                     return true;
                 }
             }
-            VISICAD.VISIList punkteUndVectoren = (VISICAD.VISIList)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("39980321-3291-11D0-8C76-00AA0048E5CC")));
+            VISICAD.VISIList punkteUndVectoren = new VISICAD.VISIList();
             punkteUndVectoren.Init(3, 4);
-            VISICAD.VISIPoint origin = (VISICAD.VISIPoint)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("D2735300-2DAE-11D0-8C70-00AA0048E5CC")));
+            VISICAD.VISIPoint origin = new VISICAD.VISIPoint();
             origin.Put(currentSurr.WorkplaneOrigin.X, currentSurr.WorkplaneOrigin.Y, currentSurr.WorkplaneOrigin.Z);
             punkteUndVectoren.AddItem(origin);
             //creiere Punkt für x-Punkt+list.add

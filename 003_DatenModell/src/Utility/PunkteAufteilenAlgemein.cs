@@ -45,7 +45,7 @@ namespace DatenModell.Utility
             ZENLELIN.BaseGeo.Vektor normalizedRichtungsvektor = Richtungsvektor.getNormVector();
             double längeAbschnitt = Richtungsvektor.Betrag / AnzahlSegmente;
             int AnzahlSegmenteSchleifenwert = AnzahlSegmente - 1;
-            VISIPoint berechnungsSchritte_Punkt = (VISIPoint)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("D2735300-2DAE-11D0-8C70-00AA0048E5CC")));
+            VISIPoint berechnungsSchritte_Punkt = new VISIPoint();
             berechnungsSchritte_Punkt.Put(p1.X, p1.Y, p1.Z);
             for (int i = 1; i <= AnzahlSegmenteSchleifenwert; ++i)
             {

@@ -30,19 +30,19 @@ namespace DatenModell.Utility
         private static void erzeugeTasterMitParameter(MesspunktVisi currMP)
         {
             var taster = currMP.CurrentTaster as Taster_Userdefined;
-            VISICAD.VISIMatrix currWPMatrix            = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
-            VISICAD.VISIMatrix currWPMatrixTransponiert= (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
+            VISICAD.VISIMatrix currWPMatrix            = new VISIMatrix();
+            VISICAD.VISIMatrix currWPMatrixTransponiert= new VISIMatrix();
 
-            VISIBody kugelBody      = (VISIBody)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("36528AC2-73CC-11D0-8CCD-00AA0048E5CC")));
-            VISIBody cylinderBody   = (VISIBody)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("36528AC2-73CC-11D0-8CCD-00AA0048E5CC")));
-            VISIBody halterBody     = (VISIBody)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("36528AC2-73CC-11D0-8CCD-00AA0048E5CC")));
+            VISIBody kugelBody      = new VISIBody();
+            VISIBody cylinderBody   = new VISIBody();
+            VISIBody halterBody     = new VISIBody();
 
-            VISIList bodyList = (VISIList)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("39980321-3291-11D0-8C76-00AA0048E5CC")));
-            VISIPoint halterMittelPunkt = (VISIPoint)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("D2735300-2DAE-11D0-8C70-00AA0048E5CC")));
+            VISIList bodyList = new VISIList();
+            VISIPoint halterMittelPunkt = new VISIPoint();
 
             VISISolidFactory solFactory = MyVisiObjects.MySolidFactory;
-            VISIWorkPlane wp            = (VISIWorkPlane)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("B3E7D5B2-CD22-11D0-BB1E-00A0C928B99F")));
-            VISIFace taster_Flaeche     = (VISIFace)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("78661A52-AA8B-11D0-BB05-00A0C928B99F")));
+            VISIWorkPlane wp            = new VISIWorkPlane();
+            VISIFace taster_Flaeche     = new VISIFace();
 
             wp.GetDefault();
             wp.WorkPlaneWorld(out currWPMatrix, out currWPMatrixTransponiert);
@@ -101,10 +101,10 @@ namespace DatenModell.Utility
         private static void erzeugeCADTaster(MesspunktVisi currMP)
         {
             var taster = currMP.CurrentTaster as Taster_MitCAD;
-            VISICAD.VISIMatrix currWPMatrix = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
-            VISICAD.VISIMatrix currWPMatrixTransponiert = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
-            VISIWorkPlane wp = (VISIWorkPlane)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("B3E7D5B2-CD22-11D0-BB1E-00A0C928B99F")));
-            VISIFace taster_Flaeche = (VISIFace)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("78661A52-AA8B-11D0-BB05-00A0C928B99F")));
+            VISICAD.VISIMatrix currWPMatrix = new VISIMatrix();
+            VISICAD.VISIMatrix currWPMatrixTransponiert = new VISIMatrix();
+            VISIWorkPlane wp = new VISIWorkPlane();
+            VISIFace taster_Flaeche = new VISIFace();
 
             wp.GetDefault();
             wp.WorkPlaneWorld(out currWPMatrix, out currWPMatrixTransponiert);
@@ -114,7 +114,7 @@ namespace DatenModell.Utility
             VISIPoint _Tasterpunkt = currMP.Tasterpunkt;
 
             _SolFactory.ReadAllSolids();
-            VISIList _SolIDsVorher = (VISIList)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("39980321-3291-11D0-8C76-00AA0048E5CC")));
+            VISIList _SolIDsVorher = new VISIList();
             _SolIDsVorher.Init(_SolFactory.ResultList.Count, 7);
             _SolIDsVorher = _SolFactory.ResultList;
             var _TasterSolIDs = new List<int>();
@@ -126,7 +126,7 @@ namespace DatenModell.Utility
             _Appl.MergeFileEx( taster.FullNameToTasterWkf, _Tasterpunkt, 1.0, 0.0, 0);
             _SolFactory.ReadAllSolids();
 
-            VISIList _SolIDsNachher = (VISIList)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("39980321-3291-11D0-8C76-00AA0048E5CC")));
+            VISIList _SolIDsNachher = new VISIList();
             _SolIDsNachher.Init(_SolFactory.ResultList.Count, 7);
             _SolIDsNachher = _SolFactory.ResultList;
 
@@ -165,14 +165,14 @@ namespace DatenModell.Utility
         public static void erzeugeTasterGeo( MesspunktVisi currMP)
         {
 
-            VISIList _DrawnElements = (VISIList)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("39980321-3291-11D0-8C76-00AA0048E5CC")));
-            VISIAttribute _UsedAttribut = (VISIAttribute)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("E0E6B66A-2E4D-11D0-8C71-00AA0048E5CC")));
-            VISIElement _UsedElement = (VISIElement)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("E0E6B667-2E4D-11D0-8C71-00AA0048E5CC")));
-            VISIMatrix currWPMatrix = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
-            VISIMatrix currWPMatrixTransponiert = (VISIMatrix)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("C93F6882-3DA6-11D0-8C90-00AA0048E5CC")));
+            VISIList _DrawnElements = new VISIList();
+            VISIAttribute _UsedAttribut = new VISIAttribute();
+            VISIElement _UsedElement = new VISIElement();
+            VISIMatrix currWPMatrix = new VISIMatrix();
+            VISIMatrix currWPMatrixTransponiert = new VISIMatrix();
 
 
-            VISIWorkPlane wp = (VISIWorkPlane)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("B3E7D5B2-CD22-11D0-BB1E-00A0C928B99F")));
+            VISIWorkPlane wp = new VISIWorkPlane();
             wp.GetDefault();
             wp.WorkPlaneWorld(out currWPMatrix, out currWPMatrixTransponiert);
 
@@ -181,7 +181,7 @@ namespace DatenModell.Utility
             Int32 _NewDBKey;
 
 
-            _NewElement = (VISIElement)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("E0E6B667-2E4D-11D0-8C71-00AA0048E5CC")));
+            _NewElement = new VISIElement();
 
             if (globalConfigSystem.ZeichneSimulationsGeo)
             {
@@ -198,7 +198,7 @@ namespace DatenModell.Utility
 
 
                 _DrawnElements.Init(0, 6);
-                VISIPoint _UsedPoint = (VISIPoint)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("D2735300-2DAE-11D0-8C70-00AA0048E5CC")));
+                VISIPoint _UsedPoint = new VISIPoint();
 
                 double cd_diff = (currMP.Anfahrlaenge_mm - currMP.CurrentTaster.Tasterradius_in_mm) / 1000d;
                 _UsedPoint.X = currMP.Tasterpunkt.X + cd_diff * currMP.NormVector_Abs.CX;
@@ -206,17 +206,17 @@ namespace DatenModell.Utility
                 _UsedPoint.Z = currMP.Tasterpunkt.Z + cd_diff * currMP.NormVector_Abs.CZ;
                 currMP.EckpunktAnfahren = _UsedPoint;
 
-                VISISegment _UsedSegment = (VISISegment)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("D2735303-2DAE-11D0-8C70-00AA0048E5CC")));
+                VISISegment _UsedSegment = new VISISegment();
                 _UsedSegment.P1.X = _UsedPoint.X;
                 _UsedSegment.P1.Y = _UsedPoint.Y;
                 _UsedSegment.P1.Z = _UsedPoint.Z;
 
                 Double xWertSegmentPunkt2 = 0.0d;
 
-                VISIPoint _TransformedPoint = (VISIPoint)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("D2735300-2DAE-11D0-8C70-00AA0048E5CC")));
+                VISIPoint _TransformedPoint = new VISIPoint();
                 _TransformedPoint = _UsedPoint;
 
-                VISIElement _MatrixElement = (VISIElement)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("E0E6B667-2E4D-11D0-8C71-00AA0048E5CC")));
+                VISIElement _MatrixElement = new VISIElement();
                 _MatrixElement.Type = 1;
                 _MatrixElement.Data = _TransformedPoint;
                 _MatrixElement.WorkMatrix = currWPMatrix;
@@ -255,7 +255,7 @@ namespace DatenModell.Utility
                 currMP.dbKeyEilgangLinie = _NewDBKey;
 
 
-                VISISegment _UsedSegment2 = (VISISegment)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("D2735303-2DAE-11D0-8C70-00AA0048E5CC")));
+                VISISegment _UsedSegment2 = new VISISegment();
                 _UsedSegment2.P1.X = currMP.Tasterpunkt.X;
                 _UsedSegment2.P1.Y = currMP.Tasterpunkt.Y;
                 _UsedSegment2.P1.Z = currMP.Tasterpunkt.Z;

@@ -49,8 +49,7 @@ namespace Datenmodell_VISI
             {
                 if (appl == null)
                 {
-                    Type t = Type.GetTypeFromCLSID(new Guid("FC9DA725-3CDD-11D0-8C8F-00AA0048E5CC"));
-                    appl = (VISIApplication)Activator.CreateInstance(t);
+                    appl = new VISIApplication();
                     appl.Visible = 1;
                 }
                 return appl;
@@ -66,8 +65,7 @@ namespace Datenmodell_VISI
             {
                 if (db == null)
                 {
-                    Type t = Type.GetTypeFromCLSID(new Guid("3EF091F2-2E86-11D0-8C72-00AA0048E5CC"));
-                    db = (VISIDatabase)Activator.CreateInstance(t);
+                    db = new VISIDatabase();
                 }
 
                 return db;
@@ -83,8 +81,7 @@ namespace Datenmodell_VISI
             {
                 if (asm == null)
                 {
-                    Type t = Type.GetTypeFromCLSID(new Guid("EB686665-6148-4FD8-9894-1A8696BF5473"));
-                    asm = (VISIAssemblyManager)Activator.CreateInstance(t);
+                    asm = new VISIAssemblyManager();
                 }
                 return asm;
             }
@@ -99,8 +96,7 @@ namespace Datenmodell_VISI
             {
                 if (exp == null)
                 {
-                    Type t = Type.GetTypeFromCLSID(new Guid("BFB533F1-C260-11D2-8A05-0080C8F27E9D"));
-                    exp = (VISIExport)Activator.CreateInstance(t);
+                    exp = new VISIExport();
                 }
                 return exp;
             }
@@ -115,8 +111,7 @@ namespace Datenmodell_VISI
             {
                 if (sf == null)
                 {
-                    Type t = Type.GetTypeFromCLSID(new Guid("36528AC4-73CC-11D0-8CCD-00AA0048E5CC"));
-                    sf = (VISISolidFactory)Activator.CreateInstance(t);
+                    sf = new VISISolidFactory();
                 }
                 return sf;
             }
@@ -131,8 +126,7 @@ namespace Datenmodell_VISI
             {
                 if (pick == null)
                 {
-                    Type t = Type.GetTypeFromCLSID(new Guid("64BF3EC4-381B-11D0-8C86-00AA0048E5CC"));
-                    pick = (VISIPick)Activator.CreateInstance(t);
+                    pick = new VISIPick();
                 }
                 return pick;
             }
