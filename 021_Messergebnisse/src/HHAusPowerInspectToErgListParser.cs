@@ -23,17 +23,17 @@ namespace Messergebnisse
             ErgebnisListe erg = new ErgebnisListe();
             for (int i = 0; i < myPunkteLinesFile1.Count; i++)
             {
-                String curLine = myPunkteLinesFile1[i].Replace("-", " -").Replace("+", " +").Replace(",", ".")
-                    .Replace("O", "").Replace("X", "").Replace("Y", "").Replace("Z", "").Replace("G800", "").Replace("G801", "").Replace("I", "").Replace("J", "").Replace("K", "").Replace("o", "").Replace("L", "").Replace("U", "").Replace("R", "");
+                String curLine = myPunkteLinesFile1[i].Substring(myPunkteLinesFile1[i].IndexOf("G80")).Replace("-", " -").Replace("+", " +").Replace(",", ".")
+                    .Replace("O", " ").Replace("X", " ").Replace("Y", " ").Replace("Z", " ").Replace("I", " ").Replace("J", " ").Replace("K", " ").Replace("o", " ").Replace("L", " ").Replace("U", " ").Replace("R", " ").Replace("T", " ");
 
                 String[] curParts = curLine.Split((char[])null, StringSplitOptions.RemoveEmptyEntries);
 
                 Punkt3D istPunkt = new Punkt3D();
                 Punkt3D sollPunkt = new Punkt3D();
 
-                istPunkt.X = double.Parse(curParts[11], nf);
-                istPunkt.Y = double.Parse(curParts[12], nf);
-                istPunkt.Z = double.Parse(curParts[13], nf);
+                istPunkt.X = double.Parse(curParts[10], nf);
+                istPunkt.Y = double.Parse(curParts[11], nf);
+                istPunkt.Z = double.Parse(curParts[12], nf);
 
                 sollPunkt.X = double.Parse(curParts[1], nf);
                 sollPunkt.Y = double.Parse(curParts[2], nf);
@@ -43,7 +43,7 @@ namespace Messergebnisse
                 double vektJ = double.Parse(curParts[5], nf);
                 double vektK = double.Parse(curParts[6], nf);
 
-                double Caeschen = double.Parse(curParts[14], nf);
+                double Caeschen = double.Parse(curParts[13], nf);
 
                 double tolUnten = DatenModell.globalConfigAuswertung.ToleranzMin;
                 double tolOben = DatenModell.globalConfigAuswertung.ToleranzMax;

@@ -20,7 +20,7 @@ namespace Messergebnisse
             List<string> pDataList = lesePunkteAusTextFile(fileToLoad);
             List<string> pNdfDataList = lesePunkteAusTextFile(fileToLoadNdf);
 
-            PrüfeAufGeradeAnzahl(pDataList);
+            PrüfeAufGeradeAnzahl(pDataList.GetRange(11, pDataList.Count - 11));
 
             List<double> pKalibrierungTasterRadien = new List<double>();
             List<Vektor> pMesswertFlächenVektoren = new List<Vektor>();
@@ -69,11 +69,14 @@ namespace Messergebnisse
                                                                curKalibrierTasterversatz * curEbene.CY, 
                                                                curKalibrierTasterversatz * curEbene.CZ);
 
-                    Punkt3D curKalibrier_SollPunkt = new Punkt3D(curKalibrier_IstZuSoll.CX + pKalibrier_SollPunkte[i].X, curKalibrier_IstZuSoll.CX + pKalibrier_SollPunkte[i].Y, curKalibrier_IstZuSoll.CX + pKalibrier_SollPunkte[i].Z);
+                    Punkt3D curKalibrier_SollPunkt = new Punkt3D(curKalibrier_IstZuSoll.CX + pKalibrier_SollPunkte[i].X, curKalibrier_IstZuSoll.CY + pKalibrier_SollPunkte[i].Y, curKalibrier_IstZuSoll.CZ + pKalibrier_SollPunkte[i].Z);
                     Punkt3D curKalibrier_IstPunkt = new Punkt3D();
                     curKalibrier_IstPunkt.X = pKalibrier_SollPunkte[i+(pKalibrier_SollPunkte.Count/2)].X + (curKalibrierTasterversatz * curEbene.CX);
                     curKalibrier_IstPunkt.Y = pKalibrier_SollPunkte[i+(pKalibrier_SollPunkte.Count/2)].Y + (curKalibrierTasterversatz * curEbene.CY);
                     curKalibrier_IstPunkt.Z = pKalibrier_SollPunkte[i+(pKalibrier_SollPunkte.Count/2)].Z + (curKalibrierTasterversatz * curEbene.CZ);
+
+                    pMesswertFlächenVektoren.Add(new Vektor(curKalibrier_SollPunkt, curIstPunkt));
+                    cntKalibriersätze++;
 
                     Punkt3D curKalibrier_IstPunktModifiziert = modifiziereIstPunktMitKalibrierwerten(curKalibrier_IstPunkt,
                                                                                                     pMesswertFlächenVektoren[cntKalibriersätze - 1]);
