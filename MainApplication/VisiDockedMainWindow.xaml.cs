@@ -10,6 +10,9 @@ namespace MainApplication
     {
         public bool _isClosed;
 
+        //gemeinsame Daten aller Tabs, jedem Tab mit initTab übergeben
+        private TabDatenSynchronisierer.TabDaten globalTabDaten = new TabDatenSynchronisierer.TabDaten();
+
         public VisiDockedMainWindow()
         {
             InitializeComponent();
