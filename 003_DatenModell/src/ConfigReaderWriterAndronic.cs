@@ -13,7 +13,7 @@ namespace DatenModell
             {
                 try
                 {
-                    GlobalUtility.SerializeStatic.Deserialize(typeof(DatenModell.globalConfigAndronic), fullNameToConfig);
+                    ZENLELIN.Utility.SerializeStatic.Deserialize(typeof(DatenModell.globalConfigAndronic), fullNameToConfig);
                 }
                 catch (System.Exception)
                 {
@@ -33,7 +33,7 @@ namespace DatenModell
             {
                 if (!System.IO.Directory.Exists(startupDir))
                     System.IO.Directory.CreateDirectory(startupDir);
-                GlobalUtility.SerializeStatic.Serialize(typeof(DatenModell.globalConfigAndronic), fullNameToConfig);
+                ZENLELIN.Utility.SerializeStatic.Serialize(typeof(DatenModell.globalConfigAndronic), fullNameToConfig);
             }
             catch (System.Exception userException)
             {

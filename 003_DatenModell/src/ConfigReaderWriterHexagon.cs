@@ -13,7 +13,7 @@ namespace DatenModell
             {
                 try
                 {
-                    GlobalUtility.SerializeStatic.Deserialize(typeof(DatenModell.globalConfigHexagon), fullNameToConfig);
+                    ZENLELIN.Utility.SerializeStatic.Deserialize(typeof(DatenModell.globalConfigHexagon), fullNameToConfig);
                 }
                 catch (System.Exception)
                 {
@@ -33,7 +33,7 @@ namespace DatenModell
             {
                 if (!System.IO.Directory.Exists(startupDir))
                     System.IO.Directory.CreateDirectory(startupDir);
-                GlobalUtility.SerializeStatic.Serialize(typeof(DatenModell.globalConfigHexagon), fullNameToConfig);
+                ZENLELIN.Utility.SerializeStatic.Serialize(typeof(DatenModell.globalConfigHexagon), fullNameToConfig);
             }
             catch (System.Exception userException)
             {

@@ -1,4 +1,4 @@
-using ZENLELIN.Utility.Datenmodell_VISI.Picker;
+using static ZENLELIN.Utility.Datenmodell_VISI.Picker;
 using System;
 using System.CodeDom.Compiler;
 using VISICAD;

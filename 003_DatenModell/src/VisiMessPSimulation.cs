@@ -1,7 +1,7 @@
 using ZENLELIN.BaseGeo;
 using ZENLELIN.Utility;
 using ZENLELIN.Utility.Datenmodell_VISI;
-using ZENLELIN.Utility.Datenmodell_VISI.MyVisiObjects;
+using static ZENLELIN.Utility.Datenmodell_VISI.MyVisiObjects;
 using System;
 using System.Collections.Generic;
 using System.Globalization;

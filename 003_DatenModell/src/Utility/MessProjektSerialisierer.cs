@@ -3,14 +3,12 @@ using System.IO;
 using System.Linq;
 using System.Xml;
 using System.Xml.Serialization;
-using ZENLELIN.Utility.Datenmodell_VISI.Nonstatics;
 using ZENLELIN.BaseGeo;
 using ZENLELIN.Utility.Datenmodell_VISI;
 using ToolManager;
 using ZENLELIN.Utility;
 using System.Windows;
 using System.Windows.Input;
-using ZENLELIN.Utility.Datenmodell_VISI.Nonstatics.Tasterstuff;
 
 namespace DatenModell.Utility
 {

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using ZENLELIN.Utility.Datenmodell_VISI.Nonstatics;
 using VISICAD;
 
 namespace DatenModell.Utility

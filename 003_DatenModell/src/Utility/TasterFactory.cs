@@ -6,7 +6,6 @@ using VISICAD;
 using ZENLELIN.Utility.Datenmodell_VISI;
 using System.IO;
 using ToolManager;
-using ToolManager.Data;
 
 namespace DatenModell.Utility
 {

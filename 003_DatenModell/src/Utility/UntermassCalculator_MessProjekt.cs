@@ -1,5 +1,4 @@
 using ZENLELIN.Utility.Datenmodell_VISI;
-using ZENLELIN.Utility.Datenmodell_VISI.Nonstatics;
 namespace DatenModell.Utility
 {
     public static class UntermassCalculator_MessProjekt
