@@ -134,6 +134,16 @@ namespace VISICAD
 
         public void UpdateSolidsOnScreen() { }
 
+        /// <summary>Saves the view as a PNG; nothing is rendered here, so the image is blank.</summary>
+        public void SaveImage(string fileName, int width, int height)
+        {
+            using (var bmp = new System.Drawing.Bitmap(width, height))
+            {
+                System.Drawing.Graphics.FromImage(bmp).Clear(System.Drawing.Color.White);
+                bmp.Save(fileName, System.Drawing.Imaging.ImageFormat.Png);
+            }
+        }
+
         private static VISIList AllBodies()
         {
             var sf = new VISISolidFactory();
