@@ -27,8 +27,7 @@ namespace LandeVan.SinumerikSchnittstelle
                 a = 0;
                 c = Math.Atan2(-plane.ycx, plane.ycy);
             }
-            // + 0.0 macht aus -0 eine 0, damit kein "-0" im NC-Code steht
-            return Tuple.Create(DoubleThings.ToDegree(a) + 0.0, DoubleThings.ToDegree(b) + 0.0, DoubleThings.ToDegree(c) + 0.0);
+            return Tuple.Create(DoubleThings.ToDegree(a), DoubleThings.ToDegree(b), DoubleThings.ToDegree(c));
         }
     }
 }
