@@ -15,12 +15,11 @@ namespace LandeVan.Modell
         {
             List<INCKomponent> liste = new List<INCKomponent>();
             INCKomponent[] ausNCCode = p.KomponentenlisteOriginalAusNCCode;
-            List<Operation> operationen = new List<Operation>(p.AlleOperationen);
             WorkPlaneKomponente aktuelleWorkplane = p.ProjektNullpunkt;
             Werkzeug aktuellesWerkzeug = null;
             int nächsteAusNCCode = 0;
 
-            foreach (Operation op in operationen)
+            foreach (Operation op in p.AlleOperationen)
             {
                 int indexAusNCCode = Array.IndexOf(ausNCCode, op);
                 for (; nächsteAusNCCode <= indexAusNCCode; nächsteAusNCCode++)
