@@ -12,7 +12,7 @@ namespace LandeVan.VorlagenTexte
     /// </summary>
     public class VorlagenListe
     {
-        public const string Dateiname = "Vorlagen.txt";
+        private const string Dateiname = "Vorlagen.txt";
 
         private static VorlagenListe liste;
 
