@@ -17,10 +17,10 @@ namespace MessenPP.ZK
         public static int AnzahlSchlicht;
         public static int AnzahlPolier;
 
-        public static string UntermassSchrupp = "0";
-        public static string UntermassVorschlicht = "0";
-        public static string UntermassSchlicht = "0";
-        public static string UntermassPolier = "0";
+        public static string UntermassSchrupp = string.Empty;
+        public static string UntermassVorschlicht = string.Empty;
+        public static string UntermassSchlicht = string.Empty;
+        public static string UntermassPolier = string.Empty;
 
         public static List<string> UntermassListe = new List<string>();
         public static List<string> TasterTipListe = new List<string>();
