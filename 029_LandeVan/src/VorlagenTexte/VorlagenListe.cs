@@ -1,5 +1,6 @@
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Text;
 using LandeVan.Modell;
 
@@ -17,6 +18,7 @@ namespace LandeVan.VorlagenTexte
         private static VorlagenListe liste;
 
         private readonly Dictionary<string, List<string>> vorlagen = new Dictionary<string, List<string>>();
+        private readonly string datei;
 
         public static VorlagenListe Liste
         {
@@ -28,8 +30,9 @@ namespace LandeVan.VorlagenTexte
             }
         }
 
-        private VorlagenListe(string datei)
+        internal VorlagenListe(string datei)
         {
+            this.datei = datei;
             List<string> aktuelleVorlage = null;
             foreach (string zeile in File.ReadAllLines(datei, Encoding.UTF8))
             {
@@ -54,6 +57,28 @@ namespace LandeVan.VorlagenTexte
             if (vorlagen.TryGetValue(steuerung + "." + art, out zeilen))
                 return zeilen.ToArray();
             return new string[0];
+        }
+
+        /// <summary>
+        /// Ersetzt die Vorlage (VorlagenForm; leere Zeilen fallen wie beim Lesen weg); wirksam für danach erzeugte Elemente, gespeichert mit speichern()
+        /// </summary>
+        public void setText(PPS steuerung, VorlagenArt art, string[] zeilen)
+        {
+            vorlagen[steuerung + "." + art] = zeilen.Where(z => z.Trim().Length > 0).ToList();
+        }
+
+        /// <summary>
+        /// Schreibt alle Vorlagen in die Datei zurück, aus der sie gelesen wurden
+        /// </summary>
+        public void speichern()
+        {
+            var zeilen = new List<string>();
+            foreach (var vorlage in vorlagen)
+            {
+                zeilen.Add("[" + vorlage.Key + "]");
+                zeilen.AddRange(vorlage.Value);
+            }
+            File.WriteAllLines(datei, zeilen, Encoding.UTF8);
         }
     }
 }
