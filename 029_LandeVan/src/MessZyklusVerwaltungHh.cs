@@ -345,7 +345,7 @@ namespace LandeVan
             MenuItem myMenuItem = sender as MenuItem;
             if (myMenuItem.Parent != null && myMenuItem.Parent is MenuItem)
             {
-                if ((myMenuItem.Parent as MenuItem).Header.ToString().Contains("danach"))
+                if ((myMenuItem.Parent as MenuItem).Header.ToString().Contains(FormsResourceStrings.Get(ResourceString.PD_anhaehngen)))
                 {
                     OpHilfsMethoden.operationNachSelectedItemEinfügen(myOperation, myProjekt, myMainTreeView);
                 }

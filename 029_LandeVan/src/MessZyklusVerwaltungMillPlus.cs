@@ -389,7 +389,7 @@ namespace LandeVan
 
             if (mi.Parent != null && mi.Parent is MenuItem)
             {
-                if ((mi.Parent as MenuItem).Header.ToString().Contains("danach"))
+                if ((mi.Parent as MenuItem).Header.ToString().Contains(Tools.FormsResourceStrings.Get(Tools.ResourceString.PD_anhaehngen)))
                     OpHilfsMethoden.operationNachSelectedItemEinfügen(myOP, this.myProjekt, myMainTreeView);
                 else // ist normal davor
                     OpHilfsMethoden.operationVorSelectedItemEinfügen(myOP, this.myProjekt, myMainTreeView);
@@ -448,7 +448,7 @@ namespace LandeVan
 
             if (menuItem.Parent != null && menuItem.Parent is MenuItem)
             {
-                if ((menuItem.Parent as MenuItem).Header.ToString().Contains("danach"))
+                if ((menuItem.Parent as MenuItem).Header.ToString().Contains(Tools.FormsResourceStrings.Get(Tools.ResourceString.PD_anhaehngen)))
                     OpHilfsMethoden.operationNachSelectedItemEinfügen(myOP, this.myProjekt, myMainTreeView);
                 else // ist normal davor
                     OpHilfsMethoden.operationVorSelectedItemEinfügen(myOP, this.myProjekt, myMainTreeView);
@@ -537,7 +537,7 @@ namespace LandeVan
 
             if (menuItem.Parent != null && menuItem.Parent is MenuItem)
             {
-                if ((menuItem.Parent as MenuItem).Header.ToString().Contains("danach"))
+                if ((menuItem.Parent as MenuItem).Header.ToString().Contains(Tools.FormsResourceStrings.Get(Tools.ResourceString.PD_anhaehngen)))
                     OpHilfsMethoden.operationNachSelectedItemEinfügen(myOP, this.myProjekt, myMainTreeView);
                 else // ist normal davor
                     OpHilfsMethoden.operationVorSelectedItemEinfügen(myOP, this.myProjekt, myMainTreeView);
@@ -577,7 +577,7 @@ namespace LandeVan
             MenuItem menuItem = sender as MenuItem; // Objekt casten, um an die Namen der datenmenge zu kommen
             if (menuItem.Parent != null && menuItem.Parent is MenuItem)
             {
-                if ((menuItem.Parent as MenuItem).Header.ToString().Contains("danach"))
+                if ((menuItem.Parent as MenuItem).Header.ToString().Contains(Tools.FormsResourceStrings.Get(Tools.ResourceString.PD_anhaehngen)))
                     OpHilfsMethoden.operationNachSelectedItemEinfügen(myOP, this.myProjekt, myMainTreeView);
                 else // ist normal davor
                     OpHilfsMethoden.operationVorSelectedItemEinfügen(myOP, this.myProjekt, myMainTreeView);

@@ -344,7 +344,7 @@ namespace LandeVan
       {
          if (parentMI != null)
          {
-            if (parentMI.Header.ToString().Contains("danach"))
+            if (parentMI.Header.ToString().Contains(Tools.FormsResourceStrings.Get(Tools.ResourceString.PD_anhaehngen)))
             {
                Modell.OpHilfsMethoden.operationNachSelectedItemEinfügen(myOp, myProjekt, myMainTreeView);
             }
