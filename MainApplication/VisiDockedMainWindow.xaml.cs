@@ -16,11 +16,13 @@ namespace MainApplication
         public VisiDockedMainWindow()
         {
             InitializeComponent();
+            alroRiaTab.initTab();
         }
 
         protected override void OnClosed(EventArgs e)
         {
             base.OnClosed(e);
+            alroRiaTab.OnCloseOperations();
             _isClosed = true;
         }
     }
