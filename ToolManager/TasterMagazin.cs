@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using System.Collections.ObjectModel;
 using System.ComponentModel;
 using System.IO;
 using System.Runtime.Serialization;
@@ -25,7 +26,7 @@ namespace ToolManager
         }
 
         [DataMember]
-        public List<ITaster> TasterListe { get; private set; } = new List<ITaster>();
+        public ObservableCollection<ITaster> TasterListe { get; private set; } = new ObservableCollection<ITaster>();
 
         /// <summary>
         /// Index des im AlroRia-Tab gewählten Tasters (an die ComboBox gebunden)

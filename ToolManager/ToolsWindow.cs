@@ -1,3 +1,4 @@
+using System;
 using System.Collections.ObjectModel;
 using System.Windows;
 using System.Windows.Controls;
@@ -26,8 +27,12 @@ namespace ToolManager
             var btn_OK = new Button { Content = "OK", Width = 80, IsDefault = true };
             btn_OK.Click += (s, e) =>
             {
+                // die Liste des Magazins bleibt dasselbe Objekt (gebunden an die Taster-Auswahl der Tabs), der gewählte Taster bleibt gewählt
+                int gewählt = TasterMagazin.LoadAndGet.SelectedTasterIndexAlroRia;
                 TasterMagazin.LoadAndGet.TasterListe.Clear();
-                TasterMagazin.LoadAndGet.TasterListe.AddRange(tasterListe);
+                foreach (ITaster taster in tasterListe)
+                    TasterMagazin.LoadAndGet.TasterListe.Add(taster);
+                TasterMagazin.LoadAndGet.SelectedTasterIndexAlroRia = Math.Min(gewählt, tasterListe.Count - 1);
                 TasterMagazin.LoadAndGet.speichern();
                 DialogResult = true;
             };
