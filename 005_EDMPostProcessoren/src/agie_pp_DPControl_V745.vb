@@ -1322,17 +1322,17 @@ Public Class agie_pp_DPControl_V745
             eleTempMenge = elektrode.WorkTyp.AnzahlschlichtElektroden
             ' A count of 0 or less runs this loop zero times, so no tool number is used.
             For j = 1 To eleTempMenge
-                definiereAgieXMLTools(zaehlerfuerEleMenge, elektrode, writer, 1)
+                definiereAgieXMLTools(zaehlerfuerEleMenge, elektrode, writer, 2)
                 zaehlerfuerEleMenge = zaehlerfuerEleMenge + 1
             Next
             eleTempMenge = elektrode.WorkTyp.AnzahlvorschlichtElektroden
             For j = 1 To eleTempMenge
-                definiereAgieXMLTools(zaehlerfuerEleMenge, elektrode, writer, 2)
+                definiereAgieXMLTools(zaehlerfuerEleMenge, elektrode, writer, 3)
                 zaehlerfuerEleMenge = zaehlerfuerEleMenge + 1
             Next
             eleTempMenge = elektrode.WorkTyp.AnzahlschruppElektroden
             For j = 1 To eleTempMenge
-                definiereAgieXMLTools(zaehlerfuerEleMenge, elektrode, writer, 3)
+                definiereAgieXMLTools(zaehlerfuerEleMenge, elektrode, writer, 1)
                 zaehlerfuerEleMenge = zaehlerfuerEleMenge + 1
             Next
             eleTempMenge = elektrode.WorkTyp.AnzahlPolishElektroden

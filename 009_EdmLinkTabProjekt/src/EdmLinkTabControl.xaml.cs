@@ -10,7 +10,7 @@ using System.Windows.Input;
 using System.Windows.Shapes;
 
 using EDM_Datenmodell;
-using EDM_Datenmodell.VisiXML;
+using static EDM_Datenmodell.VisiXML;
 
 using System.Reflection;
 

@@ -2,7 +2,7 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
 using EDM_Datenmodell;
-using EDM_Datenmodell.VisiXML;
+using static EDM_Datenmodell.VisiXML;
 using System.Text.RegularExpressions;
 
 namespace EdmLinkTabProjekt

@@ -1,5 +1,5 @@
 using EDM_Datenmodell;
-using EDM_Datenmodell.VisiXML;
+using static EDM_Datenmodell.VisiXML;
 using EDM_PostProcessoren;
 using System;
 using System.Collections.Generic;
