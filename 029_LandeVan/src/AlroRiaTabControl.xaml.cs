@@ -1164,6 +1164,8 @@ namespace LandeVan
             foreach (string steuerung_der_aufzählung in Enum.GetNames(typeof(PPS)))
             {
                 PPS neuePPS = (PPS)Enum.Parse(typeof(PPS), steuerung_der_aufzählung);
+                //PPS.Alle ist keine wählbare Steuerung
+                if (neuePPS == PPS.Alle) continue;
 
                 //Contextmenü für Baugruppe erzeugen
                 var mi = new MenuItem();
