@@ -140,7 +140,7 @@ namespace VISICAD
             using (var bmp = new System.Drawing.Bitmap(width, height))
             {
                 System.Drawing.Graphics.FromImage(bmp).Clear(System.Drawing.Color.White);
-                bmp.Save(fileName, System.Drawing.Imaging.ImageFormat.Png);
+                using (var fs = File.Create(fileName)) bmp.Save(fs, System.Drawing.Imaging.ImageFormat.Png); // managed stream: MONO_IOMAP maps the path
             }
         }
 

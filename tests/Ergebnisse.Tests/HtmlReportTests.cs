@@ -47,5 +47,17 @@ namespace Ergebnisse.Tests
             Assert.Contains("<div id=\"statusgruen\"><h2>Status OK</h2></div>", html);
             Assert.Contains("src=\"data:image/png;base64,AQID\"", html);
         }
+
+        [Fact]
+        public void BildschirmfotoLiegtAlsPngNebenDemProgramm()
+        {
+            string ordner = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
+            Directory.CreateDirectory(ordner);
+
+            VISIScreenShotCreator.SavePngFileFromVISI(Path.Combine(ordner, "Teil1.h"));
+
+            byte[] png = File.ReadAllBytes(Path.Combine(ordner, "Teil1.png"));
+            Assert.Equal(new byte[] { 0x89, (byte)'P', (byte)'N', (byte)'G' }, png.Take(4).ToArray());
+        }
     }
 }
