@@ -771,8 +771,8 @@ namespace LandeVan
 
                 if (newItem.Tag is Operation)
                 {
-                    //Operation unter einem Messwerkzeug
-                    if ((newItem.Parent as TreeViewItem).Tag is MessWerkzeug)
+                    //Operation mit einem Messwerkzeug (im Baum hängt sie unter ihrer Workplane)
+                    if ((newItem.Tag as Operation).WerkzeugDerOP is MessWerkzeug)
                     {
                         foreach (var taster in this.myTasterMagazin.TasterListe)
                         {
