@@ -4,6 +4,7 @@
 using System;
 using System.Collections.Generic;
 using System.Drawing;
+using System.Text;
 using System.Text.RegularExpressions;
 using System.Windows.Forms;
 
@@ -100,12 +101,12 @@ namespace ScintillaNET
 
         public void IndicatorFillRange(int position, int length)
         {
-            färbe(position, length, null, Indicators[IndicatorCurrent].FillColor);
+            färbe(position, length, Indicators[IndicatorCurrent].FillColor);
         }
 
         public void IndicatorClearRange(int position, int length)
         {
-            färbe(position, length, null, Styles[Style.Default].BackColor);
+            färbe(position, length, Styles[Style.Default].BackColor);
         }
 
         protected override void OnTextChanged(EventArgs e)
@@ -117,10 +118,28 @@ namespace ScintillaNET
                 färbeCpp();
         }
 
+        /// <summary>Färbt den ganzen Text auf einmal (als RTF): Kommentare, Strings, Zahlen und die beiden Schlüsselwortlisten</summary>
         private void färbeCpp()
         {
             string text = Text;
-            färbe(0, text.Length, Styles[Style.Cpp.Default], null);
+            var farben = new List<Color>();
+            var rtf = new StringBuilder();
+            void schreibe(string teil, int style)
+            {
+                Color farbe = Styles[style].ForeColor;
+                if (!farben.Contains(farbe))
+                    farben.Add(farbe);
+                rtf.Append(@"\cf").Append(farben.IndexOf(farbe) + 1).Append(' ');
+                foreach (char c in teil)
+                {
+                    if (c == '\\' || c == '{' || c == '}') rtf.Append('\\').Append(c);
+                    else if (c == '\n') rtf.Append("\\par\n");
+                    else if (c == '\t') rtf.Append(@"\tab ");
+                    else if (c > 127) rtf.Append(@"\u").Append((short)c).Append('?');
+                    else if (c != '\r') rtf.Append(c);
+                }
+            }
+            int pos = 0;
             foreach (Match m in cppToken.Matches(text))
             {
                 int style;
@@ -138,25 +157,38 @@ namespace ScintillaNET
                     style = Style.Cpp.Word2;
                 else
                     continue;
-                färbe(m.Index, m.Length, Styles[style], null);
+                schreibe(text.Substring(pos, m.Index - pos), Style.Cpp.Default);
+                schreibe(m.Value, style);
+                pos = m.Index + m.Length;
+            }
+            schreibe(text.Substring(pos), Style.Cpp.Default);
+
+            Style standard = Styles[Style.Cpp.Default];
+            var kopf = new StringBuilder(@"{\rtf1\ansi{\fonttbl{\f0 " + standard.Font + @";}}{\colortbl;");
+            foreach (Color c in farben)
+                kopf.Append(@"\red").Append(c.R).Append(@"\green").Append(c.G).Append(@"\blue").Append(c.B).Append(';');
+            kopf.Append(@"}\f0\fs").Append((int)(standard.Size * 2)).Append(' ');
+            int selStart = SelectionStart;
+            färbtGerade = true;
+            try
+            {
+                Rtf = kopf.ToString() + rtf + "}";
+                Select(selStart, 0);
+            }
+            finally
+            {
+                färbtGerade = false;
             }
         }
 
-        private void färbe(int position, int length, Style style, Color? hintergrund)
+        private void färbe(int position, int length, Color hintergrund)
         {
             int selStart = SelectionStart, selLength = SelectionLength;
             färbtGerade = true;
             try
             {
                 Select(position, length);
-                if (style != null)
-                {
-                    SelectionFont = new Font(style.Font, style.Size);
-                    SelectionColor = style.ForeColor;
-                    SelectionBackColor = style.BackColor;
-                }
-                if (hintergrund.HasValue)
-                    SelectionBackColor = hintergrund.Value;
+                SelectionBackColor = hintergrund;
                 Select(selStart, selLength);
             }
             finally
