@@ -989,7 +989,7 @@ namespace LandeVan
             {
                 //Image Source also ändern
                 //URI ist im aktuellen Projekt, codet wird in Bitmap umgerechnet und zurück gegeben
-                BitmapImage uriSource = new BitmapImage(new Uri(@"IMG/Schnellselektion_an.png", UriKind.Relative));
+                BitmapImage uriSource = new BitmapImage(new Uri(@"pack://application:,,,/LandeVan;component/IMG/Schnellselektion_an.png", UriKind.Absolute));
                 this.CB_Schnellsel_Image.Source = uriSource;
                 this.myProjekt.myMessZyklusVerwaltung.setPickerDF_Schnellselektion(true);
             }
@@ -999,7 +999,7 @@ namespace LandeVan
         {
             if (this.IsLoaded)
             {
-                BitmapImage uriSource = new BitmapImage(new Uri(@"IMG/Schnellselektion_aus.png", UriKind.Relative));
+                BitmapImage uriSource = new BitmapImage(new Uri(@"pack://application:,,,/LandeVan;component/IMG/Schnellselektion_aus.png", UriKind.Absolute));
                 this.CB_Schnellsel_Image.Source = uriSource;
                 this.myProjekt.myMessZyklusVerwaltung.setPickerDF_Schnellselektion(false);
             }

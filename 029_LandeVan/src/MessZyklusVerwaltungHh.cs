@@ -43,7 +43,7 @@ namespace LandeVan
             Image image;
 
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus400.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus400.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "400 GRUNDDREHUNG";
             myMenuItem.Click += MI_Click;
@@ -51,7 +51,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus401.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus401.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "401 ROT 2 BOHRUNGEN";
             myMenuItem.Click += MI_Click;
@@ -59,7 +59,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus402.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus402.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "402 ROT 2 ZAPFEN";
             myMenuItem.Click += MI_Click;
@@ -67,7 +67,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus403.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus403.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "403 ROT UEBER DREHACHSE";
             myMenuItem.Click += MI_Click;
@@ -79,7 +79,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus408.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus408.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "408 BZPKT MITTE NUT";
             myMenuItem.Click += MI_Click;
@@ -87,7 +87,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus409.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus409.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "409 BZPKT MITTE STEG";
             myMenuItem.Click += MI_Click;
@@ -95,7 +95,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus410.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus410.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "410 BZPKT RECHTECK INNEN";
             myMenuItem.Click += MI_Click;
@@ -103,7 +103,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus411.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus411.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "411 BZPKT RECHTECK AUSSEN";
             myMenuItem.Click += MI_Click;
@@ -111,7 +111,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus412.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus412.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "412 BZPKT KREIS INNEN";
             myMenuItem.Click += MI_Click;
@@ -119,7 +119,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus413.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus413.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "413 BZPKT KREIS AUSSEN";
             myMenuItem.Click += MI_Click;
@@ -127,7 +127,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus414.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus414.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "414 BZPKT ECKE AUSSEN";
             myMenuItem.Click += MI_Click;
@@ -135,7 +135,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus415.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus415.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "415 BZPKT ECKE INNEN";
             myMenuItem.Click += MI_Click;
@@ -143,7 +143,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus417.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus417.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "417 BZPKT TS.-ACHSE";
             myMenuItem.Click += MI_Click;
@@ -151,7 +151,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus418.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus418.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "418 BZPKT 4 BOHRUNGEN";
             myMenuItem.Click += MI_Click;
@@ -159,7 +159,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus419.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus419.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "419 BZPKT EINZELNE ACHSE";
             myMenuItem.Click += MI_Click;
@@ -170,7 +170,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus420.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus420.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "420 MESSEN WINKEL";
             myMenuItem.Click += MI_Click;
@@ -178,7 +178,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus421.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus421.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "421 MESSEN KREIS INNEN";
             myMenuItem.Click += MI_Click;
@@ -186,7 +186,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus422.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus422.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "422 MESSEN KREIS AUSSEN";
             myMenuItem.Click += MI_Click;
@@ -194,7 +194,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus423.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus423.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "423 MESSEN RECHTECK INNEN";
             myMenuItem.Click += MI_Click;
@@ -202,7 +202,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus424.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus424.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "424 MESSEN RECHTECK AUSSEN";
             myMenuItem.Click += MI_Click;
@@ -210,7 +210,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus425.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus425.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "425 MESSEN BREITE INNEN";
             myMenuItem.Click += MI_Click;
@@ -218,7 +218,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus426.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus426.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "426 MESSEN STEG AUSSEN";
             myMenuItem.Click += MI_Click;
@@ -226,7 +226,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus427.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus427.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "427 MESSEN KOORDINATE";
             myMenuItem.Click += MI_Click;
@@ -234,7 +234,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus431.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus431.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "431 MESSEN EBENE";
             myMenuItem.Click += MI_Click;
@@ -252,7 +252,7 @@ namespace LandeVan
 
             myMenuItem = new MenuItem();
             image = new Image();
-            image.Source = new BitmapImage(new System.Uri("IMG/Zyklus247.png", System.UriKind.Relative));
+            image.Source = new BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Zyklus247.png", System.UriKind.Absolute));
             myMenuItem.ToolTip = image;
             myMenuItem.Header = "247 BEZUGSPUNKT SETZEN";
             myMenuItem.Click += MI_247_Click;

@@ -83,7 +83,7 @@ namespace LandeVan
             // G620
             mi = new System.Windows.Controls.MenuItem();
            System.Windows.Controls.Image imgToolTip620 = new Image();
-            imgToolTip620.Source = new BitmapImage(new Uri("IMG/G620_Winkel.png", UriKind.Relative));
+            imgToolTip620.Source = new BitmapImage(new Uri("pack://application:,,,/LandeVan;component/IMG/G620_Winkel.png", UriKind.Absolute));
             mi.ToolTip = imgToolTip620;
             mi.Header = "G620 Messen Winkel";
             mi.Click += MI_Click;
@@ -92,7 +92,7 @@ namespace LandeVan
             // G621
             mi = new System.Windows.Controls.MenuItem();
             System.Windows.Controls.Image imgToolTip621 = new Image();
-            imgToolTip621.Source = new BitmapImage(new Uri("IMG/G621_Position.png", UriKind.Relative));
+            imgToolTip621.Source = new BitmapImage(new Uri("pack://application:,,,/LandeVan;component/IMG/G621_Position.png", UriKind.Absolute));
             mi.ToolTip = imgToolTip621;
             mi.Header = "G621 Messen Position";
             mi.Click += MI_Click;
@@ -103,7 +103,7 @@ namespace LandeVan
             // G622
             mi = new System.Windows.Controls.MenuItem();
             System.Windows.Controls.Image imgToolTip622 = new Image();
-            imgToolTip622.Source = new BitmapImage(new Uri("IMG/G622_EckeAu.png", UriKind.Relative));
+            imgToolTip622.Source = new BitmapImage(new Uri("pack://application:,,,/LandeVan;component/IMG/G622_EckeAu.png", UriKind.Absolute));
             mi.ToolTip = imgToolTip622;
             mi.Header = "G622 Messen Ecke Außen";
             mi.Click += MI_Click;
@@ -112,7 +112,7 @@ namespace LandeVan
             // G623
             mi = new System.Windows.Controls.MenuItem();
             System.Windows.Controls.Image imgToolTip623 = new Image();
-            imgToolTip623.Source = new BitmapImage(new Uri("IMG/G623_EckeIn.png", UriKind.Relative));
+            imgToolTip623.Source = new BitmapImage(new Uri("pack://application:,,,/LandeVan;component/IMG/G623_EckeIn.png", UriKind.Absolute));
             mi.ToolTip = imgToolTip623;
             mi.Header = "G623 Messen Ecke Innen";
             mi.Click += MI_Click;
@@ -121,7 +121,7 @@ namespace LandeVan
             // G626 
             mi = new System.Windows.Controls.MenuItem();
             System.Windows.Controls.Image imgToolTip626 = new Image();
-            imgToolTip626.Source = new BitmapImage(new Uri("IMG/G626_RechteckAu.png", UriKind.Relative));
+            imgToolTip626.Source = new BitmapImage(new Uri("pack://application:,,,/LandeVan;component/IMG/G626_RechteckAu.png", UriKind.Absolute));
             mi.ToolTip = imgToolTip626;
             mi.Header = "G626 Messen Rechteck Außen";
             mi.Click += MI_Click;
@@ -131,7 +131,7 @@ namespace LandeVan
             // G627
             mi = new System.Windows.Controls.MenuItem();
             System.Windows.Controls.Image imgToolTip627 = new Image();
-            imgToolTip627.Source = new BitmapImage(new Uri("IMG/G627_RechteckIn.png", UriKind.Relative));
+            imgToolTip627.Source = new BitmapImage(new Uri("pack://application:,,,/LandeVan;component/IMG/G627_RechteckIn.png", UriKind.Absolute));
             mi.ToolTip = imgToolTip627;
             mi.Header = "G627 Messen Rechteck Innen";
             mi.Click += MI_Click;
@@ -140,7 +140,7 @@ namespace LandeVan
             // G628
             mi = new System.Windows.Controls.MenuItem();
             System.Windows.Controls.Image imgToolTip628 = new Image();
-            imgToolTip628.Source = new BitmapImage(new Uri("IMG/G628_KreisAu.png", UriKind.Relative));
+            imgToolTip628.Source = new BitmapImage(new Uri("pack://application:,,,/LandeVan;component/IMG/G628_KreisAu.png", UriKind.Absolute));
             mi.ToolTip = imgToolTip628;
             mi.Header = "G628 Messen Kreis Aussen";
             mi.Click += MI_Click;
@@ -149,7 +149,7 @@ namespace LandeVan
             // G629
             mi = new System.Windows.Controls.MenuItem();
             System.Windows.Controls.Image imgToolTip629 = new Image();
-            imgToolTip629.Source = new BitmapImage(new Uri("IMG/G629_KreisIn.png", UriKind.Relative));
+            imgToolTip629.Source = new BitmapImage(new Uri("pack://application:,,,/LandeVan;component/IMG/G629_KreisIn.png", UriKind.Absolute));
             mi.ToolTip = imgToolTip629;
             mi.Header = "G629 Messen Kreis Innen";
             mi.Click += MI_Click;
@@ -163,7 +163,7 @@ namespace LandeVan
             // G631 Ebene Schieflage
             mi = new System.Windows.Controls.MenuItem();
             System.Windows.Controls.Image imgToolTip631 = new Image();
-            imgToolTip631.Source = new BitmapImage(new Uri("IMG/G631_EbeneSchief.png", UriKind.Relative));
+            imgToolTip631.Source = new BitmapImage(new Uri("pack://application:,,,/LandeVan;component/IMG/G631_EbeneSchief.png", UriKind.Absolute));
             mi.ToolTip = imgToolTip631;
             mi.Header = "G631 Messen Ebene-Schieflage";
             mi.Click += MI_Click;
@@ -174,7 +174,7 @@ namespace LandeVan
             // G633 Winkel 2 Bohrungen
             mi = new System.Windows.Controls.MenuItem();
             System.Windows.Controls.Image imgToolTip633 = new Image();
-            imgToolTip633.Source = new BitmapImage(new Uri("IMG/G633_Winkel2Bohr.png", UriKind.Relative));
+            imgToolTip633.Source = new BitmapImage(new Uri("pack://application:,,,/LandeVan;component/IMG/G633_Winkel2Bohr.png", UriKind.Absolute));
             mi.ToolTip = imgToolTip633;
             mi.Header = "G633 Messen Winkel 2 Bohrungen";
             mi.Click += MI_Click;
@@ -183,7 +183,7 @@ namespace LandeVan
             // G634 Mitte 4 Bohrungen
             mi = new System.Windows.Controls.MenuItem();
             System.Windows.Controls.Image imgToolTip634 = new Image();
-            imgToolTip634.Source = new BitmapImage(new Uri("IMG/G634_Mitte4Bohr.png", UriKind.Relative));
+            imgToolTip634.Source = new BitmapImage(new Uri("pack://application:,,,/LandeVan;component/IMG/G634_Mitte4Bohr.png", UriKind.Absolute));
             mi.ToolTip = imgToolTip634;
             mi.Header = "G634 Messen Mitte 4 Bohrungen";
             mi.Click += MI_Click;

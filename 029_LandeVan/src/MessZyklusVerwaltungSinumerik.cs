@@ -46,7 +46,7 @@ namespace LandeVan
 
          MenuItem MI1 = new MenuItem();
          Image myImage1 = new Image();
-         myImage1.Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("IMG/Cyc977_nut.png", System.UriKind.Relative));
+         myImage1.Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Cyc977_nut.png", System.UriKind.Absolute));
 
          MI1.ToolTip = myImage1;
          MI1.Header = "977 NUT XY";
@@ -56,7 +56,7 @@ namespace LandeVan
 
          MenuItem MI2 = new MenuItem();
          Image myImage2 = new Image();
-         myImage2.Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("IMG/Cyc977_steg.png", System.UriKind.Relative));
+         myImage2.Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Cyc977_steg.png", System.UriKind.Absolute));
 
          MI2.ToolTip = myImage2;
          MI2.Header = "977 STEG XY";
@@ -65,7 +65,7 @@ namespace LandeVan
 
          MenuItem MI3 = new MenuItem();
          Image myImage3 = new Image();
-         myImage3.Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("IMG/Cyc977_rechteckT.png", System.UriKind.Relative));
+         myImage3.Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Cyc977_rechteckT.png", System.UriKind.Absolute));
 
          MI3.ToolTip = myImage3;
          MI3.Header = "977 RECHTECK INNEN";
@@ -74,7 +74,7 @@ namespace LandeVan
 
          MenuItem MI4 = new MenuItem();
          Image myImage4 = new Image();
-         myImage4.Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("IMG/Cyc977_rechteckZapfen.png", System.UriKind.Relative));
+         myImage4.Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Cyc977_rechteckZapfen.png", System.UriKind.Absolute));
 
          MI4.ToolTip = myImage4;
          MI4.Header = "977 RECHTECK AUSSEN";
@@ -83,7 +83,7 @@ namespace LandeVan
 
          MenuItem MI5 = new MenuItem();
          Image myImage5 = new Image();
-         myImage5.Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("IMG/Cyc977_bohr.png", System.UriKind.Relative));
+         myImage5.Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Cyc977_bohr.png", System.UriKind.Absolute));
 
          MI5.ToolTip = myImage5;
          MI5.Header = "977 BOHRUNG";
@@ -92,7 +92,7 @@ namespace LandeVan
 
          MenuItem MI6 = new MenuItem();
          Image myImage6 = new Image();
-         myImage6.Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("IMG/Cyc977_kreisZapfen.png", System.UriKind.Relative));
+         myImage6.Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Cyc977_kreisZapfen.png", System.UriKind.Absolute));
 
          MI6.ToolTip = myImage6;
          MI6.Header = "977 WELLE";
@@ -101,7 +101,7 @@ namespace LandeVan
 
          MenuItem MI7 = new MenuItem();
          Image myImage7 = new Image();
-         myImage7.Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("IMG/Cyc979_KreisSegInnen.png", System.UriKind.Relative));
+         myImage7.Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Cyc979_KreisSegInnen.png", System.UriKind.Absolute));
 
          MI7.ToolTip = myImage7;
          MI7.Header = "979 KREISSEGMENT INNEN";
@@ -110,7 +110,7 @@ namespace LandeVan
 
          MenuItem MI8 = new MenuItem();
          Image myImage8 = new Image();
-         myImage8.Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("IMG/Cyc979_KreisSegAussen.png", System.UriKind.Relative));
+         myImage8.Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Cyc979_KreisSegAussen.png", System.UriKind.Absolute));
 
          MI8.ToolTip = myImage8;
          MI8.Header = "979 KREISSEGMENT AUSSEN";
@@ -119,7 +119,7 @@ namespace LandeVan
 
          MenuItem MI9 = new MenuItem();
          Image myImage9 = new Image();
-         myImage9.Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("IMG/Cyc978.png", System.UriKind.Relative));
+         myImage9.Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Cyc978.png", System.UriKind.Absolute));
 
          MI9.ToolTip = myImage9;
          MI9.Header = "978 FLAECHENPUNKT XYZ";
@@ -128,7 +128,7 @@ namespace LandeVan
 
          MenuItem MI10 = new MenuItem();
          Image myImage10 = new Image();
-         myImage10.Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("IMG/Cyc998.png", System.UriKind.Relative));
+         myImage10.Source = new System.Windows.Media.Imaging.BitmapImage(new System.Uri("pack://application:,,,/LandeVan;component/IMG/Cyc998.png", System.UriKind.Absolute));
 
          MI10.ToolTip = myImage10;
          MI10.Header = "998 WINKEL";
