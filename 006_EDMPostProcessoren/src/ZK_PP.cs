@@ -1,4 +1,4 @@
-using EDMPowerShell.AutomationInterop.EDMLink;
+using ZK_Schema = GemeinsamePP_Klassen.ZK_Schema;
 using GemeinsamePP_Klassen;
 using System;
 using System.Collections.Generic;

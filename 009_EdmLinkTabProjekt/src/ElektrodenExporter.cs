@@ -42,7 +42,7 @@ namespace EdmLinkTabProjekt
             return exportDictionary.Find(info => info.Typ == typ).PPTyp;
         }
 
-        public static List<FileInfo> exportiereElektrodenListe(string fileName, string filterName, List<ElektrodenDaten> elektrodenListe, List<Werkstueck> werkstückListe, string FullFileNameToVisiXML)
+        public static List<FileInfo> exportiereElektrodenListe(string fileName, string filterName, List<ElektrodenDaten> elektrodenListe, List<VisiXML.Werkstueck> werkstückListe, string FullFileNameToVisiXML)
         {
             ExportTypen typEnum = getExportTypFromFilterstring(filterName);
 
