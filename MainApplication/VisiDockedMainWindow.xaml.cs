@@ -17,6 +17,7 @@ namespace MainApplication
         {
             InitializeComponent();
             alroRiaTab.initTab();
+            edmLinkTab.initTab(globalTabDaten);
         }
 
         protected override void OnClosed(EventArgs e)
