@@ -73,6 +73,8 @@ namespace EDM_PostProcessoren
                         groupsNotExported.Add(group);
                 }
                 ws.EdmGruppen.RemoveAll(group => groupsNotExported.Contains(group));
+                if (ws.EdmGruppen.Count == 0)
+                    itemsNotExportet.Add(ws);
             }
             currentProject.Werkstuecke.RemoveAll(item => itemsNotExportet.Contains(item));
             return exportierePP(currentProject, FileNameforExport);
