@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using DatenModell;
 
-namespace vCheckTabProjekt
+namespace vCheckTabProjekt.Formate
 {
 	/*
 	 * Diese Klasse bzw. ihre Methoden geben nur generalisierte Strings mit den Endungen und
@@ -18,6 +18,12 @@ namespace vCheckTabProjekt
 				case Formattyp.HeidenHain530Zyklus3:
 				case Formattyp.HeidenHain640:
 				case Formattyp.HeidenHain640CYC444:
+				case Formattyp.HHMatrixGenerator530:
+				case Formattyp.HHMatrixGenerator640:
+				case Formattyp.HeidenHainKalibrierKugel530:
+				case Formattyp.HeidenHainKalibrierKugel640:
+				case Formattyp.HeidenHainMatrixPP530:
+				case Formattyp.HeidenHainMatrixPP640:
 					return globalConfigHeidenhain.DateiendungHeidenhain;
 				case Formattyp.VisiIges:
 					return ".igs";
@@ -37,10 +43,14 @@ namespace vCheckTabProjekt
 					return ".csv";
 				case Formattyp.Calypso:
 					return ".csv";
+				case Formattyp.Calypso2019:
+				case Formattyp.Zimmer_Welrelin_Preset:
+					return ".xml";
 				case Formattyp.Erowa:
 					return ".txt";
 				case Formattyp.AndronicSplit:
 				case Formattyp.Andronic:
+				case Formattyp.AndronicEDM:
 					return globalConfigAndronic.DateiendungAndronic;
 				case Formattyp.Makino:
 					return ".nc";
@@ -54,6 +64,15 @@ namespace vCheckTabProjekt
 					return ".csv";
 				case Formattyp.Zimmer_Welrelin:
 					return globalConfigZimmer_Welrelin.DateiendungZimmer_Welrelin;
+				case Formattyp.WenzelDmis:
+					return ".dmi";
+				case Formattyp.Quindos:
+					return ".txt";
+				case Formattyp.Sinumeric:
+				case Formattyp.SinumericMatrixGenerator:
+					return globalConfigSinumeric.DateiendungSinumeric;
+				case Formattyp.MessProjektExport:
+					return ".nmp";
 
 				default:
 					throw new ArgumentException("Unexpected Formattyp " + format, "format");
@@ -110,6 +129,34 @@ namespace vCheckTabProjekt
 					return "Erowa (*.txt)|*.txt|";
 				case Formattyp.Zimmer_Welrelin:
 					return "Zimmer_Welrelin(*" + globalConfigZimmer_Welrelin.DateiendungZimmer_Welrelin + ")|*" + globalConfigZimmer_Welrelin.DateiendungZimmer_Welrelin + "|";
+				case Formattyp.Zimmer_Welrelin_Preset:
+					return "Zimmer_Welrelin Preset (*.xml)|*.xml|";
+				case Formattyp.Calypso2019:
+					return "Calypso Zeiss 2019 (*.xml)|*.xml|";
+				case Formattyp.AndronicEDM:
+					return "Andronic EDM (*" + globalConfigAndronic.DateiendungAndronic + ")|*" + globalConfigAndronic.DateiendungAndronic + "|";
+				case Formattyp.WenzelDmis:
+					return "Wenzel DMIS (*.dmi)|*.dmi|";
+				case Formattyp.Quindos:
+					return "Quindos (*.txt)|*.txt|";
+				case Formattyp.HHMatrixGenerator530:
+					return "Heidenhain TNC530 Matrix-Generator (*" + globalConfigHeidenhain.DateiendungHeidenhain + ")|*" + globalConfigHeidenhain.DateiendungHeidenhain + "|";
+				case Formattyp.HHMatrixGenerator640:
+					return "Heidenhain TNC640 Matrix-Generator (*" + globalConfigHeidenhain.DateiendungHeidenhain + ")|*" + globalConfigHeidenhain.DateiendungHeidenhain + "|";
+				case Formattyp.HeidenHainKalibrierKugel530:
+					return "Heidenhain TNC530 Kalibrieren Kugel (*" + globalConfigHeidenhain.DateiendungHeidenhain + ")|*" + globalConfigHeidenhain.DateiendungHeidenhain + "|";
+				case Formattyp.HeidenHainKalibrierKugel640:
+					return "Heidenhain TNC640 Kalibrieren Kugel (*" + globalConfigHeidenhain.DateiendungHeidenhain + ")|*" + globalConfigHeidenhain.DateiendungHeidenhain + "|";
+				case Formattyp.HeidenHainMatrixPP530:
+					return "Heidenhain TNC530 Kalibrieren Matrix (*" + globalConfigHeidenhain.DateiendungHeidenhain + ")|*" + globalConfigHeidenhain.DateiendungHeidenhain + "|";
+				case Formattyp.HeidenHainMatrixPP640:
+					return "Heidenhain TNC640 Kalibrieren Matrix (*" + globalConfigHeidenhain.DateiendungHeidenhain + ")|*" + globalConfigHeidenhain.DateiendungHeidenhain + "|";
+				case Formattyp.Sinumeric:
+					return "Sinumerik (*" + globalConfigSinumeric.DateiendungSinumeric + ")|*" + globalConfigSinumeric.DateiendungSinumeric + "|";
+				case Formattyp.SinumericMatrixGenerator:
+					return "Sinumerik Matrix-Generator (*" + globalConfigSinumeric.DateiendungSinumeric + ")|*" + globalConfigSinumeric.DateiendungSinumeric + "|";
+				case Formattyp.MessProjektExport:
+					return "Messprojekt (*.nmp)|*.nmp|";
 
 				default:
 					throw new ArgumentException("Unexpected Formattyp " + format, "format");
@@ -127,7 +174,7 @@ namespace vCheckTabProjekt
 			}
 		}
 
-		public static String getCompleteFilterString(bool hatVCheck_I, bool hatVCheck_II, ref List<Formattyp> validFormats)
+		public static String getCompleteFilterString(bool hatVCheck_I, bool hatVCheck_II, bool hatVCheck_III, ref List<Formattyp> validFormats)
 		{
 			var FilterString = "";
 
@@ -173,12 +220,27 @@ namespace vCheckTabProjekt
 				validFormats.Add(Formattyp.AndronicSplit);
 			}
 
+			//III
+			if (hatVCheck_III) //V-Check III Formate
+			{
+				foreach (Formattyp format in new[] { Formattyp.Calypso2019, Formattyp.Quindos, Formattyp.WenzelDmis, Formattyp.Makino,
+					Formattyp.AndronicEDM, Formattyp.Zimmer_Welrelin, Formattyp.Zimmer_Welrelin_Preset, Formattyp.Sinumeric, Formattyp.SinumericMatrixGenerator,
+					Formattyp.HHMatrixGenerator530, Formattyp.HHMatrixGenerator640, Formattyp.HeidenHainKalibrierKugel530,
+					Formattyp.HeidenHainKalibrierKugel640, Formattyp.HeidenHainMatrixPP530, Formattyp.HeidenHainMatrixPP640 })
+				{
+					FilterString += GetFilterString(format);
+					validFormats.Add(format);
+				}
+			}
+
 			FilterString += GetFilterString(Formattyp.VisiStep);
 			validFormats.Add(Formattyp.VisiStep);
 			FilterString += GetFilterString(Formattyp.VisiIges);
 			validFormats.Add(Formattyp.VisiIges);
 			FilterString += GetFilterString(Formattyp.VisiSat);
 			validFormats.Add(Formattyp.VisiSat);
+			FilterString += GetFilterString(Formattyp.MessProjektExport);
+			validFormats.Add(Formattyp.MessProjektExport);
 
 			if (FilterString.EndsWith("|"))
 				FilterString = FilterString.TrimEnd('|');

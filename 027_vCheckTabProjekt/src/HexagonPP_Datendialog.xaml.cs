@@ -14,6 +14,7 @@ namespace vCheckTabProjekt
         private static readonly Regex numericRestrictions = new Regex("[^0-9.-]+");
 
         private bool isPreset;
+        private Picker.FaceAndPoint presetFaceWithPoint;
 
         public HexagonPP_Datendialog(bool IsPreset, Picker.FaceAndPoint facePoint = default(Picker.FaceAndPoint))
         {

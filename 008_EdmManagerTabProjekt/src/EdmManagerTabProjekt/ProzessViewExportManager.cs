@@ -347,7 +347,7 @@ namespace EdmManagerTabProjekt
 
             eingabeXML.export(fullfileNameEinlesen, MessP);
 
-            DateiListe.Add(new FileInfo(fullFileName));
+            DateiListe.Add(new FileInfo(fullfileNameEinlesen));
 
             return DateiListe;
         }

@@ -8,8 +8,6 @@ using Datenmodell_EdmManager.UnterSchnittstellen;
 
 using ZENLELIN.Utility.Datenmodell_VISI;
 
-using WPFExtensions;
-
 namespace EdmManagerTabProjekt
 {
     class UserDefienedOperationsVISI : IUserDefinedOperations
