@@ -16,6 +16,9 @@ namespace MainApplication
         public VisiDockedMainWindow()
         {
             InitializeComponent();
+            //Messeinstellungen (vCheck) lesen: jeder Typ der Tabelle des Readers
+            foreach (Type configTyp in DatenModell.ConfigReaderWriterVCheck.configXmlFileNameDict.Keys)
+                DatenModell.ConfigReaderWriterVCheck.readConfig(configTyp);
             alroRiaTab.initTab();
             edmLinkTab.initTab(globalTabDaten);
         }
