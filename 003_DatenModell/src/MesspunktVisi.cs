@@ -24,7 +24,8 @@ namespace DatenModell
         public MesspunktVisi(VISIPoint flaechenpunktAbs, VISIVector normVectorAbs, ITaster taster, VISIWorkPlane erzeugungsWorkPlane, double anfahrlaenge_mm)
         {
             flächenpunkt = flaechenpunktAbs.Clone();
-            NormVector_Abs = normVectorAbs;
+            NormVector_Abs = new VISIVector();
+            NormVector_Abs.Put(normVectorAbs.CX, normVectorAbs.CY, normVectorAbs.CZ); // eine Kopie: 023 dreht den übergebenen Vektor weiter
             CurrentTaster = taster;
             ErzeugungsWorkPlane = kopiereWorkPlane(erzeugungsWorkPlane);
             Anfahrlaenge_mm = anfahrlaenge_mm;
