@@ -55,7 +55,7 @@ namespace Microsoft.Office.Interop.Excel
         public Font Font { get; } = new Font();
         public object NumberFormat { get; set; }
 
-        /// <summary>A two-dimensional array fills the range cell by cell, a one-dimensional one each row, anything else every cell.</summary>
+        /// <summary>A two-dimensional array fills the range cell by cell, a one-dimensional one each row.</summary>
         public object Value
         {
             set
@@ -65,7 +65,6 @@ namespace Microsoft.Office.Interop.Excel
                     {
                         if (value is object[,] feld) blatt.zellen[Tuple.Create(z, s)] = feld[z - zeile, s - spalte];
                         else if (value is object[] reihe) blatt.zellen[Tuple.Create(z, s)] = reihe[s - spalte];
-                        else blatt.zellen[Tuple.Create(z, s)] = value;
                     }
             }
         }

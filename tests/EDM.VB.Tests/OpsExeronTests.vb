@@ -26,7 +26,7 @@ Public Class OpsExeronTests
     Public Sub MultiaxesWinkelDerArbeitsebeneStehtImOpsProgramm()
         Dim daten = LeseElektroden()
         Dim xml = "<ArrayOfMyWorkPlane><MyWorkPlane><Name>WP0</Name><ZAchseZ>1</ZAchseZ></MyWorkPlane>" &
-                  "<MyWorkPlane><Name>WP1</Name><ZAchseX>0.5</ZAchseX><ZAchseY>0</ZAchseY><ZAchseZ>0.8660254</ZAchseZ></MyWorkPlane></ArrayOfMyWorkPlane>"
+                  "<MyWorkPlane><Name>WP1</Name><ZAchseX>0.5</ZAchseX><ZAchseZ>0.8660254</ZAchseZ></MyWorkPlane></ArrayOfMyWorkPlane>"
         Dim ebenen = CType(New XmlSerializer(GetType(List(Of MyWorkPlane))).Deserialize(New StringReader(xml)), List(Of MyWorkPlane))
 
         berechnenDerWinkel(daten.myWerkstueckNeutralListe, ebenen)
