@@ -14,7 +14,7 @@ namespace DatenModell
         {
             if (!fastSelect)
             {
-                VISICAD.VISIPick MyPick = ZENLELIN.Utility.Datenmodell_VISI.MyVisiObjects.MyPick;
+                VISICAD.VISIPick MyPick = Datenmodell_VISI.MyVisiObjects.MyPick;
                 MyPick.MoreElements = 0;
                 MyPick.Filter = 2;// =VcConst.ktPoint
                 MyPick.Message = "Jetzt den Punkt wählen";
@@ -36,7 +36,7 @@ namespace DatenModell
         /// </summary>          
         public static VISICAD.VISIBody pickBodyAbsolut()
         {
-            VISICAD.VISIPick MyPick = ZENLELIN.Utility.Datenmodell_VISI.MyVisiObjects.MyPick;
+            VISICAD.VISIPick MyPick = Datenmodell_VISI.MyVisiObjects.MyPick;
             MyPick.Filter = 4096;
             MyPick.Message = "Werkstück anwählen";
             MyPick.MoreElements = 0;
@@ -55,7 +55,7 @@ namespace DatenModell
         /// </summary>          
         public static VISICAD.VISIFace pickFaceAbsolut()
         {
-            VISICAD.VISIPick MyPick = ZENLELIN.Utility.Datenmodell_VISI.MyVisiObjects.MyPick;
+            VISICAD.VISIPick MyPick = Datenmodell_VISI.MyVisiObjects.MyPick;
             MyPick.Filter = 1073741824;
             MyPick.Message = "Fläche für Messpunkt wählen";
             MyPick.MoreElements = 0;
@@ -94,7 +94,7 @@ namespace DatenModell
         /// </summary>          
         public static FaceAndPoint pickFaceAndPointAbsolut(string pickerMessageVISI)
         {
-            VISICAD.VISIPick MyPick = ZENLELIN.Utility.Datenmodell_VISI.MyVisiObjects.MyPick;
+            VISICAD.VISIPick MyPick = Datenmodell_VISI.MyVisiObjects.MyPick;
             MyPick.Filter = 1073741824;
             MyPick.Message = pickerMessageVISI;
             MyPick.MoreElements = 0;

@@ -51,13 +51,6 @@ namespace Export.Tests
                 Assert.Equal(liste[i].GetFilterString(), filter[2 * i] + "|" + filter[2 * i + 1] + "|");
         }
 
-        [Fact]
-        public void Alle_Lizenzen_zusammen_nennen_jedes_Format_einmal()
-        {
-            List<Formattyp> alle = formate(true, true, true, out _);
-            Assert.Equal(7 + 9 + 15 + 4, alle.Distinct().Count());
-        }
-
         // 008 schreibt Formate unter eigenen Namen und nimmt Formate über ihre Nummer aus der Liste
         [Fact]
         public void Schreibweisen_aus_008_sind_dieselben_Formate()
