@@ -26,7 +26,7 @@ namespace ZENLELIN.Utility.Datenmodell_VISI
         /// <param name="vectorAbsolut">Der 3D Vektor in absoluten Koordinaten</param>
         /// <param name="zielArbeitsebene">Die gegebene Zielarbeitsebene</param>
         /// <returns> Der 3D Vektor in den gegebenen Arbeitsebenen Koordinaten.</returns>
-        public static VISIVector transformVectorFromAbsToZielWorkplane(this VISIVector vectorAbsolut, VISIWorkPlane zielArbeitsebene)
+        public static VISIVector transformVectorFromAbsToZielWorkplane(VISIVector vectorAbsolut, VISIWorkPlane zielArbeitsebene)
         {
             VISIMatrix wm, iwm;
             wm = new VISIMatrix();
@@ -57,7 +57,7 @@ namespace ZENLELIN.Utility.Datenmodell_VISI
         /// <param name="vectorRelative">Der 3D Vektor in relative Koordinaten zur aktuellen Arbeitsebene</param>
         /// /// <param name="ausgangsArbeitsebene">Die gegebene Ausgangsarbeitsebene</param>
         /// <returns> Der 3D Vektor in absoluten Koordinaten.</returns>
-        public static VISIVector transformVectorFromZielWorkplaneToAbs(this VISIVector vectorRelative, VISIWorkPlane ausgangsArbeitsebene)
+        public static VISIVector transformVectorFromZielWorkplaneToAbs(VISIVector vectorRelative, VISIWorkPlane ausgangsArbeitsebene)
         {
             VISIMatrix wm, iwm;
             wm = new VISIMatrix();
@@ -90,7 +90,7 @@ namespace ZENLELIN.Utility.Datenmodell_VISI
         /// <param name="pointAbsolut">Der 3D Vektor in absoluten Koordinaten</param>
         /// <param name="zielArbeitsebene">Die gegebene Zielarbeitsebene</param>
         /// <returns> Der 3D Vektor in den gegebenen Arbeitsebenen Koordinaten.</returns>
-        public static VISIPoint transformPunktFromAbsToZielWorkplane(this VISIPoint pointAbsolut, VISIWorkPlane zielArbeitsebene)
+        public static VISIPoint transformPunktFromAbsToZielWorkplane(VISIPoint pointAbsolut, VISIWorkPlane zielArbeitsebene)
         {
             VISIMatrix wm, iwm;
             wm = new VISIMatrix();
@@ -121,7 +121,7 @@ namespace ZENLELIN.Utility.Datenmodell_VISI
         /// <param name="pointRelative">Der 3D Vektor in relative Koordinaten zur aktuellen Arbeitsebene</param>
         /// /// <param name="ausgangsArbeitsebene">Die gegebene Ausgangsarbeitsebene</param>
         /// <returns> Der 3D Vektor in absoluten Koordinaten.</returns>
-        public static VISIPoint transformPunktFromZielWorkplaneToAbs(this VISIPoint pointRelative, VISIWorkPlane ausgangsArbeitsebene)
+        public static VISIPoint transformPunktFromZielWorkplaneToAbs(VISIPoint pointRelative, VISIWorkPlane ausgangsArbeitsebene)
         {
             VISIMatrix wm, iwm;
             wm = new VISIMatrix();
@@ -138,7 +138,7 @@ namespace ZENLELIN.Utility.Datenmodell_VISI
         /// <param name="ausgangsVektor"> Der Ausgangsvektor</param>
         /// <param name="transformationsMatrix">Die gegebene Transformationsmatrix</param>
         /// <returns> Der neue transformierte Vektor aus alten Vektor und Matrix.</returns>
-        public static VISIVector transformiereVektorMitMatrix(this VISIVector ausgangsVektor, VISIMatrix transformationsMatrix)
+        public static VISIVector transformiereVektorMitMatrix(VISIVector ausgangsVektor, VISIMatrix transformationsMatrix)
         {
             VISIVector createdVector = new VISIVector();
             createdVector.Put(ausgangsVektor.CX, ausgangsVektor.CY, ausgangsVektor.CZ);
@@ -153,7 +153,7 @@ namespace ZENLELIN.Utility.Datenmodell_VISI
         /// <param name="ausgangsPunkt"> Der Ausgangspunkt</param>
         /// <param name="transformationsMatrix">Die gegebene Transformationsmatrix</param>
         /// <returns> Der neue transformierte Punkt aus alten Vektor und Matrix.</returns>
-        public static VISIPoint transformierePunktMitMatrix(this VISIPoint ausgangsPunkt, VISIMatrix transformationsMatrix)
+        public static VISIPoint transformierePunktMitMatrix(VISIPoint ausgangsPunkt, VISIMatrix transformationsMatrix)
         {
             VISIElement firstElement = new VISIElement();
             firstElement.Type = 1;

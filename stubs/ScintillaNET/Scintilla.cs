@@ -83,8 +83,7 @@ namespace ScintillaNET
         public int SearchInTarget(string text)
         {
             int start = Math.Min(TargetStart, TargetEnd), länge = Math.Abs(TargetEnd - TargetStart);
-            var vergleich = (SearchFlags & SearchFlags.MatchCase) != 0 ? StringComparison.Ordinal : StringComparison.OrdinalIgnoreCase;
-            int pos = string.IsNullOrEmpty(text) || länge < text.Length ? -1 : Text.IndexOf(text, start, länge, vergleich);
+            int pos = string.IsNullOrEmpty(text) || länge < text.Length ? -1 : Text.IndexOf(text, start, länge, StringComparison.OrdinalIgnoreCase);
             if (pos >= 0)
             {
                 TargetStart = pos;

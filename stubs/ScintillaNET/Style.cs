@@ -41,7 +41,7 @@ namespace ScintillaNET
         }
     }
 
-    public enum IndicatorStyle { Plain, Squiggle, TT, Diagonal, Strike, Hidden, Box, RoundBox, StraightBox }
+    public enum IndicatorStyle { StraightBox }
 
     /// <summary>Markierung von Textbereichen; gefüllt wird mit ForeColor, um Alpha (0..255) auf Weiß aufgehellt.</summary>
     public class Indicator
@@ -62,7 +62,7 @@ namespace ScintillaNET
         }
     }
 
-    public enum SearchFlags { None = 0, MatchCase = 4 }
+    public enum SearchFlags { None = 0 }
 
     /// <summary>Ein Textdokument des Editors; ein neues Dokument zuweisen leert den Editor.</summary>
     public class Document

@@ -78,8 +78,7 @@ namespace VISICAD
 
     public class VISIAttribute
     {
-        public void Init(int elementType) { ElementType = elementType; ColorIndex = 0; DrawStyle = 0; }
-        public int ElementType { get; private set; }
+        public void Init(int elementType) { ColorIndex = 0; DrawStyle = 0; }
         public int ColorIndex { get; set; }
         public int DrawStyle { get; set; }
         public string Name { get; set; }
@@ -144,11 +143,7 @@ namespace VISICAD
 
         public void Draw() { }
 
-        public void HighLight(int on)
-        {
-            var rec = Record();
-            if (rec != null) rec.HighLighted = on != 0;
-        }
+        public void HighLight(int on) { }
 
         private VisiHost.ElementRecord Record()
         {

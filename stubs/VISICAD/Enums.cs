@@ -19,7 +19,7 @@ namespace VISICAD
         public enum VISIListStyle { VISI_LIST_ONEDIM_OPEN = 0 }
         /// <summary>List item types (CadConstants.LTYPE_BODY, LTYPE_VECTOR).</summary>
         public enum VISIListElement { VISI_LIST_STANDARD_BODY = 7, VISI_LIST_VECTOR_2 = 12 }
-        public enum VISIConfinePoint { CONFINE_FACE = 0, CONFINE_EXTENDED = 1 }
+        public enum VISIConfinePoint { CONFINE_EXTENDED = 1 }
         /// <summary>CadConstants.VGEO_BOUNDINGBOX.</summary>
         public enum GeometricOperationCode { GEO_OP_BOUNDINGBOX = 109 }
     }

@@ -15,7 +15,6 @@ namespace VISICAD
         {
             public VISIElement Element;
             public VISIAttribute Attribute;
-            public bool HighLighted;
         }
 
         /// <summary>What the next VISIPick.Pick() returns; null = the user cancels.</summary>
@@ -120,17 +119,10 @@ namespace VISICAD
             sf.ApplyMatrix(copies);
         }
 
-        /// <summary>Shows only the solids in types; categories are not kept apart here.</summary>
-        public void SetVisibleEntities(VISIList categories, VISIList types)
-        {
-            var shown = types.Items.OfType<VISIBody>().Select(b => b.S).ToList();
-            foreach (var s in VisiHost.Entities.Values.OfType<Solid>()) s.Blanked = !shown.Contains(s);
-        }
+        /// <summary>Display only: nothing is shown here.</summary>
+        public void SetVisibleEntities(VISIList categories, VISIList types) { }
 
-        public void ResetBlankedEntities()
-        {
-            foreach (var s in VisiHost.Entities.Values.OfType<Solid>()) s.Blanked = false;
-        }
+        public void ResetBlankedEntities() { }
 
         public void UpdateSolidsOnScreen() { }
 

@@ -103,7 +103,6 @@ namespace VISICAD
         public List<Shape> Shapes = new List<Shape>();
         public string Name = "";
         public int ColorIndex;
-        public bool HighLighted, Blanked;
 
         public Extent Box()
         {
@@ -168,7 +167,7 @@ namespace VISICAD
 
         public void GetBodyID(ref int dbKey) { dbKey = Check() ? S.Key : 0; }
 
-        public void HighLight(int on) { if (Check()) S.HighLighted = on != 0; }
+        public void HighLight(int on) { }
 
         private bool Check()
         {

@@ -6,10 +6,9 @@ namespace VISICAD
     public class VISIList
     {
         internal readonly List<object> Items = new List<object>();
-        internal int ItemType;
 
-        /// <summary>Empties the list; size is only a hint, itemType the list type code (CadConstants.LTYPE_*).</summary>
-        public void Init(int size, int itemType) { Items.Clear(); ItemType = itemType; }
+        /// <summary>Empties the list; size and itemType (CadConstants.LTYPE_*) are not needed here.</summary>
+        public void Init(int size, int itemType) { Items.Clear(); }
 
         public void AddItem(object item) { Items.Add(item); }
 
