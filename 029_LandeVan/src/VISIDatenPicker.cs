@@ -7,7 +7,6 @@ using System.Data;
 using System.Linq;
 using System.Windows.Forms;
 using static ZENLELIN.Utility.Datenmodell_VISI.Picker;
-using Picker = ZENLELIN.Utility.Datenmodell_VISI.Picker;
 
 namespace LandeVan
 {
