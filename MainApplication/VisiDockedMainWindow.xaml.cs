@@ -19,6 +19,8 @@ namespace MainApplication
             //Messeinstellungen (vCheck) lesen: jeder Typ der Tabelle des Readers
             foreach (Type configTyp in DatenModell.ConfigReaderWriterVCheck.configXmlFileNameDict.Keys)
                 DatenModell.ConfigReaderWriterVCheck.readConfig(configTyp);
+            //Pfade (u.a. Ordner zur Überwachung des EDM-Link) lesen
+            GlobalConfiguration.ConfigReaderWriterPfade.readConfig();
             alroRiaTab.initTab();
             edmLinkTab.initTab(globalTabDaten);
         }
