@@ -29,24 +29,24 @@ namespace ZENLELIN.Utility
                 if (zahlenWert_unbekannteCulture.Split('.').Length > 2)
                 {
                     // ist anscheinend kulturunabängig
-                    erfolgreich = Double.TryParse(zahlenWert_unbekannteCulture, NumberStyles.Any, nfi_kz, out doubleValue);
+                    erfolgreich = Double.TryParse(zahlenWert_unbekannteCulture, NumberStyles.Float | NumberStyles.AllowThousands, nfi_kz, out doubleValue);
                 }
                 else if (zahlenWert_unbekannteCulture.Contains('.') && zahlenWert_unbekannteCulture.Contains(','))
                 {
                     // Format als Zahlfolge wie 123.000,432 erkennen
                     if (zahlenWert_unbekannteCulture.IndexOf('.') < zahlenWert_unbekannteCulture.IndexOf(','))
-                    erfolgreich = Double.TryParse(zahlenWert_unbekannteCulture, NumberStyles.Any, nfi_kz, out doubleValue);
+                    erfolgreich = Double.TryParse(zahlenWert_unbekannteCulture, NumberStyles.Float | NumberStyles.AllowThousands, nfi_kz, out doubleValue);
                     else
-                    erfolgreich = Double.TryParse(zahlenWert_unbekannteCulture, NumberStyles.Any, nfi, out doubleValue);
+                    erfolgreich = Double.TryParse(zahlenWert_unbekannteCulture, NumberStyles.Float | NumberStyles.AllowThousands, nfi, out doubleValue);
                 }
                 else if (zahlenWert_unbekannteCulture.Contains('.') == false && zahlenWert_unbekannteCulture.Split(',').Length == 2)
                 {
                     // Format als Zahlfolge wie 1,432 erkennen
-                    erfolgreich = Double.TryParse(zahlenWert_unbekannteCulture, NumberStyles.Any, nfi_kz, out doubleValue);
+                    erfolgreich = Double.TryParse(zahlenWert_unbekannteCulture, NumberStyles.Float | NumberStyles.AllowThousands, nfi_kz, out doubleValue);
                 }
                 else
                 {
-                    erfolgreich = Double.TryParse(zahlenWert_unbekannteCulture, NumberStyles.Any, nfi, out doubleValue);
+                    erfolgreich = Double.TryParse(zahlenWert_unbekannteCulture, NumberStyles.Float | NumberStyles.AllowThousands, nfi, out doubleValue);
                 }
 
                 if (!erfolgreich) throw new ArgumentException("Der Double-Wert stellt keine Zahl da");
