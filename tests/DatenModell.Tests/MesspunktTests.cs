@@ -65,5 +65,18 @@ namespace DatenModell.Tests
             Assert.DoesNotContain(body, mp.TasterBodyList);
             Assert.True(VisiMessPSimulation.prüfeTasterAufKeineKollision(body, mp));
         }
-    }
+    
+        // Eine 50 mm lange Linie wird in 4 Abschnitte geteilt: je ein eigener Punkt an den 3 inneren Teilungen
+        [Fact]
+        public void Linie_wird_in_Abschnitte_mit_eigenen_Punkten_geteilt()
+        {
+            var segment = new VISISegment();
+            segment.P2.Put(0.05, 0, 0);
+            var linie = new VISIElement { Type = 2, Data = segment };
+
+            var punkte = new PunkteAufteilenAlgemein().punkteAufteilen(new System.Collections.Generic.List<VISIElement> { linie });
+
+            Assert.Equal(new[] { 0.0125, 0.025, 0.0375 }, punkte.ConvertAll(p => System.Math.Round(p.X, 9)));
+        }
+}
 }

@@ -35,10 +35,6 @@ namespace DatenModell.Utility
 
         private List<VISIPoint> berechnePunkte(VISIPoint p1, VISIPoint p2, int AnzahlSegmente)
         {
-            if (AnzahlSegmente > 2)
-            {
-                return new List<VISIPoint>();
-            }
             List<VISIPoint> punkteZurückgeben = new List<VISIPoint>();
             ZENLELIN.BaseGeo.Vektor Richtungsvektor = new ZENLELIN.BaseGeo.Vektor(new ZENLELIN.BaseGeo.Punkt3D(p1.X, p1.Y, p1.Z), new ZENLELIN.BaseGeo.Punkt3D(p2.X, p2.Y, p2.Z));
             ZENLELIN.BaseGeo.Vektor normalizedRichtungsvektor = Richtungsvektor.getNormVector();
@@ -52,7 +48,7 @@ namespace DatenModell.Utility
                 double y = berechnungsSchritte_Punkt.Y + längeAbschnitt * normalizedRichtungsvektor.CY;
                 double z = berechnungsSchritte_Punkt.Z + längeAbschnitt * normalizedRichtungsvektor.CZ;
                 berechnungsSchritte_Punkt.Put(x,y,z);
-                punkteZurückgeben.Add(berechnungsSchritte_Punkt);
+                punkteZurückgeben.Add(berechnungsSchritte_Punkt.Clone());
             }
             return punkteZurückgeben;
         }
