@@ -242,6 +242,16 @@ namespace vCheckTabProjekt.Formate
 			FilterString += GetFilterString(Formattyp.MessProjektExport);
 			validFormats.Add(Formattyp.MessProjektExport);
 
+			//III: Heidenhain mit Zyklus 3 und Probe 444 hinten angefügt, damit der gespeicherte SpeicherIndex der übrigen gleich bleibt
+			if (hatVCheck_III)
+			{
+				foreach (Formattyp format in new[] { Formattyp.HeidenHain530Zyklus3, Formattyp.HeidenHain640CYC444 })
+				{
+					FilterString += GetFilterString(format);
+					validFormats.Add(format);
+				}
+			}
+
 			if (FilterString.EndsWith("|"))
 				FilterString = FilterString.TrimEnd('|');
 

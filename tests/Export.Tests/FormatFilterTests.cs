@@ -25,27 +25,27 @@ namespace Export.Tests
         public static IEnumerable<object[]> Gruppen()
         {
             yield return new object[] { true, false, false, new[] { Formattyp.Calypso, Formattyp.Csv, Formattyp.Hexagon, Formattyp.HexagonPreset, Formattyp.Wenzel, Formattyp.Mitutoyo, Formattyp.Erowa },
-                ".csv .csv .ini .txt .csv .csv .txt" };
+                ".csv .csv .ini .txt .csv .csv .txt", new Formattyp[0], "" };
             yield return new object[] { false, true, false, new[] { Formattyp.HeidenHain530, Formattyp.HeidenHain640, Formattyp.RoedersUSOFT, Formattyp.RoedersText,
                 Formattyp.RoedersNCTyp4, Formattyp.RoedersNCTyp2, Formattyp.RoedersCALYPSO, Formattyp.Andronic, Formattyp.AndronicSplit },
-                ".h .h .xml .txt .tab .tab .xml .PRB .PRB" };
+                ".h .h .xml .txt .tab .tab .xml .PRB .PRB", new Formattyp[0], "" };
             yield return new object[] { false, false, true, new[] { Formattyp.Calypso2019, Formattyp.Quindos, Formattyp.WenzelDmis, Formattyp.Makino, Formattyp.AndronicEDM,
                 Formattyp.Zimmer_Welrelin, Formattyp.Zimmer_Welrelin_Preset, Formattyp.Sinumeric, Formattyp.SinumericMatrixGenerator, Formattyp.HHMatrixGenerator530,
                 Formattyp.HHMatrixGenerator640, Formattyp.HeidenHainKalibrierKugel530, Formattyp.HeidenHainKalibrierKugel640, Formattyp.HeidenHainMatrixPP530, Formattyp.HeidenHainMatrixPP640 },
-                ".xml .txt .dmi .nc .PRB .txt .xml .mpf .mpf .h .h .h .h .h .h" };
-            yield return new object[] { false, false, false, new Formattyp[0], "" };
+                ".xml .txt .dmi .nc .PRB .txt .xml .mpf .mpf .h .h .h .h .h .h", new[] { Formattyp.HeidenHain530Zyklus3, Formattyp.HeidenHain640CYC444 }, " .h .h" };
+            yield return new object[] { false, false, false, new Formattyp[0], "", new Formattyp[0], "" };
         }
 
-        // Jede Gruppe bringt ihre Formate vor die immer erlaubten (VISI-CAD und Messprojekt); der gewählte FilterIndex zeigt auf
-        // das Format an derselben Stelle der Liste.
+        // Jede Gruppe bringt ihre Formate vor die immer erlaubten (VISI-CAD und Messprojekt), V-Check III zwei weitere dahinter;
+        // der gewählte FilterIndex zeigt auf das Format an derselben Stelle der Liste.
         [Theory]
         [MemberData(nameof(Gruppen))]
-        public void Gruppe_bringt_ihre_Formate_mit_Filter_und_Endung(bool I, bool II, bool III, Formattyp[] gruppe, string endungen)
+        public void Gruppe_bringt_ihre_Formate_mit_Filter_und_Endung(bool I, bool II, bool III, Formattyp[] gruppe, string endungen, Formattyp[] hinten, string endungenHinten)
         {
             List<Formattyp> liste = formate(I, II, III, out string[] filter);
 
-            Assert.Equal(gruppe.Concat(new[] { Formattyp.VisiStep, Formattyp.VisiIges, Formattyp.VisiSat, Formattyp.MessProjektExport }), liste);
-            Assert.Equal((endungen + " .stp .igs .sat .nmp").Trim(), string.Join(" ", liste.Select(f => f.GetExtension())));
+            Assert.Equal(gruppe.Concat(new[] { Formattyp.VisiStep, Formattyp.VisiIges, Formattyp.VisiSat, Formattyp.MessProjektExport }).Concat(hinten), liste);
+            Assert.Equal((endungen + " .stp .igs .sat .nmp" + endungenHinten).Trim(), string.Join(" ", liste.Select(f => f.GetExtension())));
             Assert.Equal(2 * liste.Count, filter.Length);
             for (int i = 0; i < liste.Count; i++)
                 Assert.Equal(liste[i].GetFilterString(), filter[2 * i] + "|" + filter[2 * i + 1] + "|");
