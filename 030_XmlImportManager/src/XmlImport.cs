@@ -302,13 +302,16 @@ namespace XmlImportManager
             {
                 if (myXmlDir.Name.Equals(platteName, StringComparison.CurrentCultureIgnoreCase))
                 {
+                    currentPlate.RelativerPfad = myXmlDir.FullName;
                     zugehörigeDateien = sucheZugehörigeDokumente(myXmlDir, platteName);
                 }
                 else
                 {
                     try
                     {
-                        zugehörigeDateien = sucheZugehörigeDokumente(myXmlDir.GetDirectories(platteName, System.IO.SearchOption.AllDirectories)[0], platteName);
+                        DirectoryInfo platteDir = myXmlDir.GetDirectories(platteName, System.IO.SearchOption.AllDirectories)[0];
+                        currentPlate.RelativerPfad = platteDir.FullName;
+                        zugehörigeDateien = sucheZugehörigeDokumente(platteDir, platteName);
                     }
                     catch (IndexOutOfRangeException)
                     {
