@@ -146,9 +146,24 @@ namespace Datenmodell_EdmManager
         private void parentStatusAnpassen()
         {
             Formplatte parent = this.Parent as Formplatte;
-            if (this.status != AktuellerStatus.Erledigt && parent.Status == AktuellerStatus.Erledigt)
+            if (this.status == AktuellerStatus.Erledigt)
             {
-                parent.Status = this.status;
+                Boolean doAllSiblingsHaveStatusErled = true;
+                foreach (LogElektrode x in this.Siblings)
+                {
+                    if (x.Status != AktuellerStatus.Erledigt) { doAllSiblingsHaveStatusErled = false; break; }
+                }
+                if (doAllSiblingsHaveStatusErled && parent.Status != AktuellerStatus.Erledigt)
+                {
+                    parent.Status = AktuellerStatus.Erledigt;
+                }
+            }
+            else
+            {
+                if (parent.Status == AktuellerStatus.Erledigt)
+                {
+                    parent.Status = this.status;
+                }
             }
         }
         #endregion

@@ -51,5 +51,37 @@ namespace Base.Tests
             geladen.deleteProjekt(proj.ID);
             geladen.serializeList();
         }
-    }
+    
+        // Eine XML zu einer vorhandenen Platte: die Dokumente kommen aus dem Ordner, den der Import der Platte gefunden hat
+        [Fact]
+        public void XmlWirdZuVorhandenerFormplatteHinzugefügt()
+        {
+            DB db = new DB();
+            XmlImporter.CurrentImporter.ErzeugeKomplettesProjekt(xml, db);
+            Formplatte platte1 = db.alleProjekte.Last().AlleFormplatten[0];
+
+            XmlImporter.CurrentImporter.fügeXMLZuVorhandenerFormplatteHinzu(xml, platte1);
+
+            Assert.EndsWith("Platte1", platte1.RelativerPfad);
+            Assert.Contains(platte1.Dokumente, d => d.DateiName.StartsWith("Platte1"));
+        }
+
+        // Sind alle Exemplare erledigt, werden es Elektrode, Platte und Projekt; ein wieder geöffnetes nimmt die Platte zurück
+        [Fact]
+        public void StatusErledigtSteigtBisZumProjektAuf()
+        {
+            Datenmodell_EdmManager.Projekt proj = new DB().erzeugeProjekt("P", "");
+            Formplatte platte = proj.erstelleFormplatte("Platte");
+            PhysElektrode phys = platte.erstelleLogischeElektrode("E1", "1").erstellePhysElektrode("E1-R", ElektrodenTyp.Schruppen);
+            EleExemplar a = phys.erstelleElektrodenExemplar("E1-R-1"), b = phys.erstelleElektrodenExemplar("E1-R-2");
+
+            a.Status = AktuellerStatus.Erledigt;
+            Assert.Equal(AktuellerStatus.InVorbereitung, platte.Status);
+            b.Status = AktuellerStatus.Erledigt;
+            Assert.Equal(AktuellerStatus.Erledigt, platte.Status);
+            Assert.Equal(AktuellerStatus.Erledigt, proj.Status);
+            b.Status = AktuellerStatus.Nacharbeit;
+            Assert.Equal(AktuellerStatus.Nacharbeit, platte.Status);
+        }
+}
 }
