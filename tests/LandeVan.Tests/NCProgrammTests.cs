@@ -58,6 +58,18 @@ namespace LandeVan.Tests
             Assert.Equal(File.ReadAllLines(Testprogramm), ReNumber.reNumber(p.createCompleteNC_Code(), 0, 1));
         }
 
+        // Die Tag-Zeile einer Sinumerik-Arbeitsebene behält ihre Schlüssel, das gespeicherte Programm wird wieder gelesen
+        [Fact]
+        public void SinumerikArbeitsebeneWirdWiederGelesen()
+        {
+            var wp = new WorkPlaneKomponente(new Punkt3D(10, 0, 0), new Vektor(0, 1, 0), new Vektor(-1, 0, 0), new Vektor(0, 0, 1), "WP2");
+            wp.aktualisiereDich(PPS.Sinumerik, true);
+            string datei = Path.Combine(Path.GetTempPath(), "WP2.mpf");
+            File.WriteAllLines(datei, new[] { ";HEADER_END" }.Concat(wp.AlleZeilen()));
+
+            Assert.Equal(wp, NC_Parser.parseNCCode(datei).Komponentenliste.Single());
+        }
+
         [Fact]
         public void MessoperationBekommtArbeitsebeneTasterUndRückstellung()
         {

@@ -129,7 +129,7 @@ namespace LandeVan.Tests
 
             var gekippt = new WorkPlaneKomponente(new Punkt3D(), new Vektor(1, 0, 0), new Vektor(0, 0, 1), new Vektor(0, -1, 0), "WP3");
             gekippt.aktualisiereDich(PPS.MillPlus, false);
-            Assert.Equal("; Arbeitsebene in 3-Achs ungültig, nur Drehung um Z verwendet!", gekippt.AlleZeilen()[0]);
+            Assert.Equal("; Arbeitsebene in 3-Achs ungültig, nur Drehung um Z verwendet!", gekippt.AlleZeilen()[1]);
         }
     }
 }

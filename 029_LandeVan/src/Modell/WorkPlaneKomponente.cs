@@ -164,8 +164,6 @@ namespace LandeVan.Modell
         {
             ncCode.Clear();
 
-            ncCode.Add(FaceBeginnZeile());
-
             if (multiAxis)
             {
                 ncCode.AddRange(myVorlagen.getText(currentPPS, VorlagenArt.Plane5Achs));
@@ -407,6 +405,8 @@ namespace LandeVan.Modell
 
 
             }
+            //Tag-Zeile erst nach dem Ersetzen, damit ihre Schlüssel (#XOR, #A, ...) erhalten bleiben
+            ncCode.Insert(0, FaceBeginnZeile());
         }
 
         private String tauscheStringWerte(String item, String alt, String neu)
