@@ -290,6 +290,7 @@ namespace MessenPP
                     }
 
                     System.Windows.Forms.MessageBox.Show("Achtung Messtaster wurde gewechselt bitte prüfen");
+                    ToolName = ToolName_Anpassen;
                 }
 
                 ZeileGenerieren.Add("; MESSPUNKT NR" + zeilenCounter.ToString() + " X" + xAnfahrPunkt.ToString("F" + DatenModell.globalConfigSystem.AnzahlKommastellenBeiMilimeter, format) + " Y" + yAnfahrPunkt.ToString("F" + DatenModell.globalConfigSystem.AnzahlKommastellenBeiMilimeter, format) + " Z" + zAnfahrPunkt.ToString("F" + DatenModell.globalConfigSystem.AnzahlKommastellenBeiMilimeter, format));

@@ -589,6 +589,7 @@ namespace MessenPP
                     }
 
                     MessageBox.Show("Achtung Messtaster wurde gewechselt bitte prüfen");
+                    mTasterName = mTasterNameTMP;
                 }
 
                 //Messpunkt/ Programmkopf
