@@ -289,7 +289,10 @@ namespace DatenModell.Utility
                 else
                 {
                     erzeugungsWP.GetByName(currentSurr.WorkplaneName);
-                    return true;
+                    if (erzeugungsWP.LastError == 0)
+                    {
+                        return true;
+                    }
                 }
             }
             VISICAD.VISIList punkteUndVectoren = new VISICAD.VISIList();
