@@ -123,9 +123,9 @@ namespace Datenmodell_EdmManager
         #region PRIVATE_NEU_METHODEN
         public void serializeList()
         {
+            String datum = DateTime.Now.ToString("yyyy-MM-dd_h-mm-ss");
             try
             {
-                String datum = DateTime.Now.ToString("yyyy-MM-dd_h-mm-ss");
                 File.Copy(this.PfadFuerDB + this.FileNameDB, this.PfadFuerBackup + this.FileNameDB + "_" + datum, true);
                 File.Delete(this.PfadFuerDB + this.FileNameDB);
             }
@@ -154,6 +154,17 @@ namespace Datenmodell_EdmManager
                     count++;
                 }
             } while (myStream == null && count <= 5);
+            if (myStream == null)
+            {
+                try
+                {
+                    File.Copy(this.PfadFuerBackup + this.FileNameDB + "_" + datum, this.PfadFuerDB + this.FileNameDB, false);
+                }
+                catch (Exception)
+                {
+                }
+                throw new IOException("Datenbank kann nicht geschrieben werden: " + this.PfadFuerDB + this.FileNameDB);
+            }
             // der Binder wird benötigt um Serialisieren zu können
             BinaryFormatter bf = new BinaryFormatter();
             bf.Binder = new AssemblySafeSerialisationBinder();
@@ -178,8 +189,14 @@ namespace Datenmodell_EdmManager
                   new FileStream(this.PfadFuerDB + this.FileNameDB, FileMode.Open);
                 BinaryFormatter bf = new BinaryFormatter();
                 bf.Binder = new AssemblySafeSerialisationBinder();
-                this.ProjektListe = (List<Projekt>)bf.Deserialize(myStream);
-                myStream.Close();
+                try
+                {
+                    this.ProjektListe = (List<Projekt>)bf.Deserialize(myStream);
+                }
+                finally
+                {
+                    myStream.Close();
+                }
             }
         }
         #endregion
