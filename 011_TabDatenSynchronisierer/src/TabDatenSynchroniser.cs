@@ -28,12 +28,12 @@ namespace TabDatenSynchronisierer
 
         public void registerNeueDateiCallback(ref NeueDateiErstelltHandler triggerEvent)
         {
-            triggerEvent += NeueDateiErstelltCallback;
+            triggerEvent += (senderTab, neueDateien) => NeueDateiErstelltCallback?.Invoke(senderTab, neueDateien);
         }
 
         public void registerXmlGeöffnetCallback(ref XmlInEdmLinkGeöffnetHandler triggerEvent)
         {
-            triggerEvent += XmlInEdmLinkGeöffnetCallback;
+            triggerEvent += xmlFullFileName => XmlInEdmLinkGeöffnetCallback?.Invoke(xmlFullFileName);
         }
 
         public bool DokumentIstImmernochOffen
