@@ -91,7 +91,7 @@ namespace MessenPP
                 lines.Add(";switch collision detection off");
                 lines.Add("M762");
                 lines.Add("M800");
-                lines.Add(string.Concat(new object[] { "G488 A914X", num28.ToString(formatstring, provider), "Y", num29.ToString(formatstring, provider), "Z", num30.ToString(formatstring, provider), " E", globalConfigAndronic.VorschubMessen, " C2 D0 H0 R1" }));
+                lines.Add(string.Concat(new object[] { "G488 A914X", num28.ToString(formatstring, provider), "Y", num29.ToString(formatstring, provider), "Z", num30.ToString(formatstring, provider), " E", globalConfigAndronic.VorschubMessen.ToString(provider), " C2 D0 H0 R1" }));
                 lines.Add(string.Concat(new object[] { "G79X", num15.ToString(formatstring, provider), "Y", num16.ToString(formatstring, provider), "Z", num18.ToString(formatstring, provider) }));
                 lines.Add(";Probing Move Composite End");
                 lines.Add(";switch collision detection off");
