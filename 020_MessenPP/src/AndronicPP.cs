@@ -73,8 +73,8 @@ namespace MessenPP
 
                 output.Add(";#################################################");
                 // variablen aus Messprogramm bzhw. PP-Editor
-                output.Add("Q1=" + ((globalConfigAndronic.MessSuchWeg + globalConfigAndronic.KalibrierkugelRadius) * -1).ToString() + "  ;Suchweg pos/neg");
-                output.Add("Q10=" + globalConfigAndronic.KalibrierkugelRadius + "     ;Nullpunktwert pos/neg");
+                output.Add("Q1=" + ((globalConfigAndronic.MessSuchWeg + globalConfigAndronic.KalibrierkugelRadius) * -1).ToString(nrFormat) + "  ;Suchweg pos/neg");
+                output.Add("Q10=" + globalConfigAndronic.KalibrierkugelRadius.ToString(nrFormat) + "     ;Nullpunktwert pos/neg");
                 output.Add("Q20=" + globalConfigAndronic.KalibrierkugelNP_G + "  ;Nullpunkt");
                 output.Add("Q21=" + globalConfigAndronic.Kalibrierkugel_P + "    ;Seite");
                 output.Add(";#########################################################");
@@ -84,15 +84,15 @@ namespace MessenPP
                 output.Add("G" + globalConfigAndronic.KalibrierkugelNP_G + "P" + globalConfigAndronic.Kalibrierkugel_P);          // Nullpunkt
                 output.Add("G1 B0 C0 F3000");                                   // Tischplatte in 0Grad Stellung schwenken
                 output.Add("G1X0Y0F2500");                                      // mittig auf Platte fahren (ist aber keine gesonderte Bewegung sondern geht in die Werkzeugachsenausrichtung rein)
-                output.Add("G01Z" + sicherheitsHoeheZ.ToString(numberFormat, nrFormat) + "F" + globalConfigAndronic.VorschubEilgang); //mit Anfahrlänge(kugelradius) x mm oberhalb der Kugelhalterung
+                output.Add("G01Z" + sicherheitsHoeheZ.ToString(numberFormat, nrFormat) + "F" + globalConfigAndronic.VorschubEilgang.ToString(nrFormat)); //mit Anfahrlänge(kugelradius) x mm oberhalb der Kugelhalterung
 
                 output.Add("G53");                                              // Programmierte APSolute-Koordinaten sind Maschinenkoordinaten
-                output.Add("G482B0.0000Z-" + (globalConfigAndronic.KalibrierkugelRadius + firstMessPunkt.Anfahrlaenge_mm + firstMessPunkt.CurrentTaster.Tasterradius_in_mm ).ToString() +
+                output.Add("G482B0.0000Z-" + (globalConfigAndronic.KalibrierkugelRadius + firstMessPunkt.Anfahrlaenge_mm + firstMessPunkt.CurrentTaster.Tasterradius_in_mm ).ToString(nrFormat) +
                                     "D40.0000A0. R2.I270.J4.O54N5E150.");       // Z- Antastung bis eine Messabtastabweichung vom Ende des Antastweges der Taststiftspitze festgestellt wird
                                                                                 // oder bis dieser Abstand erreicht ist
                 output.Add("G79");
                 output.Add("G" + globalConfigAndronic.KalibrierkugelNP_G + "P" + globalConfigAndronic.Kalibrierkugel_P);
-                output.Add("G01Z" + sicherheitsHoeheZ.ToString(numberFormat, nrFormat) + "F" + globalConfigAndronic.VorschubEilgang);
+                output.Add("G01Z" + sicherheitsHoeheZ.ToString(numberFormat, nrFormat) + "F" + globalConfigAndronic.VorschubEilgang.ToString(nrFormat));
                 output.Add("G1X0Y0F2500");
                 output.Add("G53");
                 //Z-Nullpunkt
@@ -192,10 +192,10 @@ namespace MessenPP
                 output.Add(";Probing Calibrate beginn Point Nr. " + iPointCounter);
 
 
-                output.Add("G01X" + kugelMittelpunktX.ToString(numberFormat, nrFormat) + "Y" + kugelMittelpunktY.ToString(numberFormat, nrFormat) + "F" + globalConfigAndronic.VorschubEilgang);
-                output.Add("G01Z" + kugelMittelpunktZ.ToString(numberFormat, nrFormat) + "F" + globalConfigAndronic.VorschubAnfahren);
-                output.Add("G01Z" + toolAbtastPunktZ.ToString(numberFormat, nrFormat) + "F" + globalConfigAndronic.VorschubAnfahren);
-                output.Add("G487X" + antastX.ToString(numberFormat, nrFormat) + "Y" + antastY.ToString(numberFormat, nrFormat) + "Z" + antastZ.ToString(numberFormat, nrFormat) + " E" + globalConfigAndronic.VorschubMessen + " D0 H0 R1");
+                output.Add("G01X" + kugelMittelpunktX.ToString(numberFormat, nrFormat) + "Y" + kugelMittelpunktY.ToString(numberFormat, nrFormat) + "F" + globalConfigAndronic.VorschubEilgang.ToString(nrFormat));
+                output.Add("G01Z" + kugelMittelpunktZ.ToString(numberFormat, nrFormat) + "F" + globalConfigAndronic.VorschubAnfahren.ToString(nrFormat));
+                output.Add("G01Z" + toolAbtastPunktZ.ToString(numberFormat, nrFormat) + "F" + globalConfigAndronic.VorschubAnfahren.ToString(nrFormat));
+                output.Add("G487X" + antastX.ToString(numberFormat, nrFormat) + "Y" + antastY.ToString(numberFormat, nrFormat) + "Z" + antastZ.ToString(numberFormat, nrFormat) + " E" + globalConfigAndronic.VorschubMessen.ToString(nrFormat) + " D0 H0 R1");
                 output.Add("G79");
 
 
@@ -207,7 +207,7 @@ namespace MessenPP
                 output.Add ("G23 P5 N=\"" + globalConfigAndronic.FesterAusgabePfad + fileNameOhneExtension + ".log\" I102");
 
 
-                output.Add("G01Z" + sicherheitsHoeheZ.ToString(numberFormat, nrFormat) + "F" + globalConfigAndronic.VorschubEilgang);
+                output.Add("G01Z" + sicherheitsHoeheZ.ToString(numberFormat, nrFormat) + "F" + globalConfigAndronic.VorschubEilgang.ToString(nrFormat));
               
 
                 output.Add(";Probing Calibrate end Point Nr. " + iPointCounter);
@@ -305,10 +305,10 @@ namespace MessenPP
                 output.Add(";Probing beginn Point Nr. " + iPointCounter);
 
 
-                output.Add("G01X" + kugelMittelpunktX.ToString(numberFormat, nrFormat) + "Y" + kugelMittelpunktY.ToString(numberFormat, nrFormat) + "F" + globalConfigAndronic.VorschubEilgang);
-                output.Add("G01Z" + kugelMittelpunktZ.ToString(numberFormat, nrFormat) + "F" + globalConfigAndronic.VorschubAnfahren);
-                output.Add("G01Z" + toolAbtastPunktZ.ToString(numberFormat, nrFormat) + "F" + globalConfigAndronic.VorschubAnfahren);
-                output.Add("G487X" + antastX.ToString(numberFormat, nrFormat) + "Y" + antastY.ToString(numberFormat, nrFormat) + "Z" + antastZ.ToString(numberFormat, nrFormat) + " E" + globalConfigAndronic.VorschubMessen + " D0 H0 R1");
+                output.Add("G01X" + kugelMittelpunktX.ToString(numberFormat, nrFormat) + "Y" + kugelMittelpunktY.ToString(numberFormat, nrFormat) + "F" + globalConfigAndronic.VorschubEilgang.ToString(nrFormat));
+                output.Add("G01Z" + kugelMittelpunktZ.ToString(numberFormat, nrFormat) + "F" + globalConfigAndronic.VorschubAnfahren.ToString(nrFormat));
+                output.Add("G01Z" + toolAbtastPunktZ.ToString(numberFormat, nrFormat) + "F" + globalConfigAndronic.VorschubAnfahren.ToString(nrFormat));
+                output.Add("G487X" + antastX.ToString(numberFormat, nrFormat) + "Y" + antastY.ToString(numberFormat, nrFormat) + "Z" + antastZ.ToString(numberFormat, nrFormat) + " E" + globalConfigAndronic.VorschubMessen.ToString(nrFormat) + " D0 H0 R1");
                 output.Add("G79");
                 output.Add(";Probing Move Composite End");
                 output.Add(";Probing Move Safe" );
@@ -320,7 +320,7 @@ namespace MessenPP
                 output.Add("G23 P5 N=\"" + globalConfigAndronic.FesterAusgabePfad + fileNameOhneExtension + ".log\" I102");
 
 
-                output.Add("G01Z" + sicherheitsHoeheZ.ToString(numberFormat, nrFormat) + "F" + globalConfigAndronic.VorschubEilgang);
+                output.Add("G01Z" + sicherheitsHoeheZ.ToString(numberFormat, nrFormat) + "F" + globalConfigAndronic.VorschubEilgang.ToString(nrFormat));
                
 
 
