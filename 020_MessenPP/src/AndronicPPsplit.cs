@@ -47,20 +47,20 @@ namespace MessenPP
             if (globalConfigAndronic.AutomatischeNullpunktaufnahmeKalibrierKugel)
             {
                 list2.Add(";#################################################");
-                list2.Add("Q1=" + (-1.0 * (globalConfigAndronic.MessSuchWeg + globalConfigAndronic.KalibrierkugelRadius)) + "  ;Suchweg pos/neg");
-                list2.Add("Q10=" + globalConfigAndronic.KalibrierkugelRadius + "     ;Nullpunktwert pos/neg");
+                list2.Add("Q1=" + (-1.0 * (globalConfigAndronic.MessSuchWeg + globalConfigAndronic.KalibrierkugelRadius)).ToString(provider) + "  ;Suchweg pos/neg");
+                list2.Add("Q10=" + globalConfigAndronic.KalibrierkugelRadius.ToString(provider) + "     ;Nullpunktwert pos/neg");
                 list2.Add("Q20=" + globalConfigAndronic.KalibrierkugelNP_G + "  ;Nullpunkt");
                 list2.Add("Q21=" + globalConfigAndronic.Kalibrierkugel_P + "    ;Seite");
                 list2.Add(";#########################################################");
                 list2.Add("G" + globalConfigAndronic.KalibrierkugelNP_G + "P" + globalConfigAndronic.Kalibrierkugel_P);
                 list2.Add("G1 B0 C0 F3000");
                 list2.Add("G1X0Y0F2500");
-                list2.Add(string.Concat(new object[] { "G01Z", num2.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubEilgang.ToString() }));
+                list2.Add(string.Concat(new object[] { "G01Z", num2.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubEilgang.ToString(provider) }));
                 list2.Add("G53");
-                list2.Add("G482B0.0000Z-" + (((globalConfigAndronic.KalibrierkugelRadius + messpunkt.Anfahrlaenge_mm) + messpunkt.CurrentTaster.Tasterradius_in_mm)) + "D40.0000A0. R2.I270.J4.O54N5E150.");
+                list2.Add("G482B0.0000Z-" + (((globalConfigAndronic.KalibrierkugelRadius + messpunkt.Anfahrlaenge_mm) + messpunkt.CurrentTaster.Tasterradius_in_mm)).ToString(provider) + "D40.0000A0. R2.I270.J4.O54N5E150.");
                 list2.Add("G79");
                 list2.Add("G" + globalConfigAndronic.KalibrierkugelNP_G + "P" + globalConfigAndronic.Kalibrierkugel_P);
-                list2.Add(string.Concat(new object[] { "G01Z", num2.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubEilgang.ToString() }));
+                list2.Add(string.Concat(new object[] { "G01Z", num2.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubEilgang.ToString(provider) }));
                 list2.Add("G1X0Y0F2500");
                 list2.Add("G53");
                 list2.Add(";Z-Nullpunkt");
@@ -115,8 +115,8 @@ namespace MessenPP
                 }
                 if (!flag)
                 {
-                    list2.Add(string.Concat(new object[] { "G01X", num22.ToString(formatstring, provider), "Y", num23.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubEilgang.ToString() }));
-                    list2.Add(string.Concat(new object[] { "G01Z", num2.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubEilgang.ToString() }));
+                    list2.Add(string.Concat(new object[] { "G01X", num22.ToString(formatstring, provider), "Y", num23.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubEilgang.ToString(provider) }));
+                    list2.Add(string.Concat(new object[] { "G01Z", num2.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubEilgang.ToString(provider) }));
                     if (globalConfigAndronic.PpAusgabeAchsenNullstellen)
                     {
                         list2.Add("G01B0C0F1000");
@@ -124,10 +124,10 @@ namespace MessenPP
                     flag = true;
                 }
                 list2.Add(";Probing Calibrate beginn Point Nr. " + num3.ToString());
-                list2.Add(string.Concat(new object[] { "G01X", num15.ToString(formatstring, provider), "Y", num16.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubEilgang.ToString() }));
-                list2.Add(string.Concat(new object[] { "G01Z", num17.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubAnfahren.ToString() }));
-                list2.Add(string.Concat(new object[] { "G01Z", num18.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubAnfahren.ToString() }));
-                list2.Add(string.Concat(new object[] { "G487X", num26.ToString(formatstring, provider), "Y", num27.ToString(formatstring, provider), "Z", num28.ToString(formatstring, provider), " E", globalConfigAndronic.VorschubMessen, " D0 H0 R1" }));
+                list2.Add(string.Concat(new object[] { "G01X", num15.ToString(formatstring, provider), "Y", num16.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubEilgang.ToString(provider) }));
+                list2.Add(string.Concat(new object[] { "G01Z", num17.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubAnfahren.ToString(provider) }));
+                list2.Add(string.Concat(new object[] { "G01Z", num18.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubAnfahren.ToString(provider) }));
+                list2.Add(string.Concat(new object[] { "G487X", num26.ToString(formatstring, provider), "Y", num27.ToString(formatstring, provider), "Z", num28.ToString(formatstring, provider), " E", globalConfigAndronic.VorschubMessen.ToString(provider), " D0 H0 R1" }));
                 list2.Add("G79");
                 list2.Add("IKV[100]=" + (10000.0 * num19).ToString(provider));
                 list2.Add("IKV[101]=" + (10000.0 * num20).ToString(provider));
@@ -135,7 +135,7 @@ namespace MessenPP
                 list2.Add(string.Concat(new object[] { "G23 P5 N=\"", globalConfigAndronic.FesterAusgabePfad, fileNameWithoutExtension, ".log\" I100" }));
                 list2.Add(string.Concat(new object[] { "G23 P5 N=\"", globalConfigAndronic.FesterAusgabePfad, fileNameWithoutExtension, ".log\" I101" }));
                 list2.Add(string.Concat(new object[] { "G23 P5 N=\"", globalConfigAndronic.FesterAusgabePfad, fileNameWithoutExtension, ".log\" I102" }));
-                list2.Add(string.Concat(new object[] { "G01Z", num2.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubEilgang.ToString() }));
+                list2.Add(string.Concat(new object[] { "G01Z", num2.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubEilgang.ToString(provider) }));
                 list2.Add(";Probing Calibrate end Point Nr. " + num3.ToString());
                 num3++;
             }
@@ -215,8 +215,8 @@ namespace MessenPP
                     lines.Add("D1");
                     lines.Add("G282 A0");
                     lines.Add("G" + globalConfigAndronic.WerkstueckNP_G + "P" + globalConfigAndronic.WerkstueckNP_P);
-                    lines.Add(string.Concat(new object[] { "G01X", num44.ToString(formatstring, provider), "Y", num45.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubEilgang.ToString() }));
-                    lines.Add(string.Concat(new object[] { "G01Z", num46.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubEilgang.ToString() }));
+                    lines.Add(string.Concat(new object[] { "G01X", num44.ToString(formatstring, provider), "Y", num45.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubEilgang.ToString(provider) }));
+                    lines.Add(string.Concat(new object[] { "G01Z", num46.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubEilgang.ToString(provider) }));
                     if (globalConfigAndronic.PpAusgabeAchsenNullstellen)
                     {
                         lines.Add("G01B0C0F1000");
@@ -225,10 +225,10 @@ namespace MessenPP
                     flag = true;
                 }
                 lines.Add(";Probing beginn Point Nr. " + num3.ToString());
-                lines.Add(string.Concat(new object[] { "G01X", num37.ToString(formatstring, provider), "Y", num38.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubEilgang.ToString() }));
-                lines.Add(string.Concat(new object[] { "G01Z", num39.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubAnfahren.ToString() }));
-                lines.Add(string.Concat(new object[] { "G01Z", num40.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubAnfahren.ToString() }));
-                lines.Add(string.Concat(new object[] { "G487X", num52.ToString(formatstring, provider), "Y", num53.ToString(formatstring, provider), "Z", num54.ToString(formatstring, provider), " E", globalConfigAndronic.VorschubMessen, " D0 H0 R1" }));
+                lines.Add(string.Concat(new object[] { "G01X", num37.ToString(formatstring, provider), "Y", num38.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubEilgang.ToString(provider) }));
+                lines.Add(string.Concat(new object[] { "G01Z", num39.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubAnfahren.ToString(provider) }));
+                lines.Add(string.Concat(new object[] { "G01Z", num40.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubAnfahren.ToString(provider) }));
+                lines.Add(string.Concat(new object[] { "G487X", num52.ToString(formatstring, provider), "Y", num53.ToString(formatstring, provider), "Z", num54.ToString(formatstring, provider), " E", globalConfigAndronic.VorschubMessen.ToString(provider), " D0 H0 R1" }));
                 lines.Add("G79");
                 lines.Add(";Probing Move Composite End");
                 lines.Add(";Probing Move Safe");
@@ -238,7 +238,7 @@ namespace MessenPP
                 lines.Add(string.Concat(new object[] { "G23 P5 N=\"", globalConfigAndronic.FesterAusgabePfad, fileNameWithoutExtension, ".log\" I100" }));
                 lines.Add(string.Concat(new object[] { "G23 P5 N=\"", globalConfigAndronic.FesterAusgabePfad, fileNameWithoutExtension, ".log\" I101" }));
                 lines.Add(string.Concat(new object[] { "G23 P5 N=\"", globalConfigAndronic.FesterAusgabePfad, fileNameWithoutExtension, ".log\" I102" }));
-                lines.Add(string.Concat(new object[] { "G01Z", num2.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubEilgang.ToString() }));
+                lines.Add(string.Concat(new object[] { "G01Z", num2.ToString(formatstring, provider), "F", globalConfigAndronic.VorschubEilgang.ToString(provider) }));
                 lines.Add(";end Point Nr:" + num3.ToString());
                 num3++;
             }
