@@ -56,6 +56,7 @@ namespace MessenPP.Heidenhain
 
             List<string> heidenhain = new List<string>();
             int countsave = 0;
+            if (hhFormat.ToLower() == "tnc640") countsave = 1;
 
             Messpunkt pMitDaten = data.MesspunktListe[0];
             double HalbmesserAusDatei = (pMitDaten.CurrentTaster.Tasterradius_in_mm * 2);
@@ -242,6 +243,7 @@ namespace MessenPP.Heidenhain
 
             //Alle punkt anfahren und schreiben
             countsave = 0;
+            if (hhFormat.ToLower() == "tnc640") countsave = 1;
             foreach (Messpunkt mp in data.MesspunktListe)
             {
                 HalbmesserAusDatei = (mp.CurrentTaster.Tasterradius_in_mm * 2);
