@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using DatenModell;
 using System.IO;
+using System.Globalization;
 
 namespace MessenPP
 {
@@ -259,25 +260,25 @@ namespace MessenPP
                 {
                     heidenhain.Add("PLANE SPATIAL SPA+0 SPB+0 SPC+0 STAY");
                 }
-                heidenhain.Add("Q43 = Q42 - " + Math.Abs(winkel));
+                heidenhain.Add("Q43 = Q42 - " + Math.Abs(winkel).ToString(CultureInfo.InvariantCulture));
                 heidenhain.Add("CYCL DEF 13.0 ORIENTIERUNG");
                 heidenhain.Add("CYCL DEF 13.1 WINKELQ43");
                 heidenhain.Add(TasterOrientierung);
-                heidenhain.Add("Q900=180+" + winkel.ToString() + " ; FLAECHENWINKEL");
+                heidenhain.Add("Q900=180+" + winkel.ToString(CultureInfo.InvariantCulture) + " ; FLAECHENWINKEL");
 
                 //3dAnfahrsequenz:
                 heidenhain.Add("; ANFAHREN");
-                heidenhain.Add("L X" + Clearance_X.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " Y" + Clearance_Y.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " Z" + Sichershöh_ge.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " R0 FMAX");
-                heidenhain.Add("L X" + Anfahrpunkt_X.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " Y" + Anfahrpunkt_Y.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " Z" + Anfahrpunkt_Z.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " FMAX");
+                heidenhain.Add("L X" + Clearance_X.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " Y" + Clearance_Y.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " Z" + Sichershöh_ge.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " R0 FMAX");
+                heidenhain.Add("L X" + Anfahrpunkt_X.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " Y" + Anfahrpunkt_Y.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " Z" + Anfahrpunkt_Z.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " FMAX");
 
                 //Zyklusparameter für heidenhain
                 heidenhain.Add("; ZYKLUSPARAMETER");
-                heidenhain.Add("FN0: Q610=" + Surface_Vector_X_negativ.ToString() + " ; X-Vektor");//Normvektor ist von Fläche weg. wir fahren auf Fläche zu. also negativ
-                heidenhain.Add("FN0: Q611=" + Surface_Vector_Y_negativ.ToString() + " ; Y-Vektor");//Normvektor ist von Fläche weg. wir fahren auf Fläche zu. also negativ
-                heidenhain.Add("FN0: Q612=" + Surface_Vector_Z_negativ.ToString() + " ; Z-vektor");//Normvektor ist von Fläche weg. wir fahren auf Fläche zu. also negativ
-                heidenhain.Add("FN0: Q603=" + Surface_X.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " ; X");
-                heidenhain.Add("FN0: Q604=" + Surface_Y.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " ; Y");
-                heidenhain.Add("FN0: Q605=" + Surface_Z.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " ; Z");
+                heidenhain.Add("FN0: Q610=" + Surface_Vector_X_negativ.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; X-Vektor");//Normvektor ist von Fläche weg. wir fahren auf Fläche zu. also negativ
+                heidenhain.Add("FN0: Q611=" + Surface_Vector_Y_negativ.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; Y-Vektor");//Normvektor ist von Fläche weg. wir fahren auf Fläche zu. also negativ
+                heidenhain.Add("FN0: Q612=" + Surface_Vector_Z_negativ.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; Z-vektor");//Normvektor ist von Fläche weg. wir fahren auf Fläche zu. also negativ
+                heidenhain.Add("FN0: Q603=" + Surface_X.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; X");
+                heidenhain.Add("FN0: Q604=" + Surface_Y.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; Y");
+                heidenhain.Add("FN0: Q605=" + Surface_Z.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; Z");
 
                 //3dMesszyklus:
                 heidenhain.Add("; MESSZYKLUS 3D");
@@ -291,10 +292,11 @@ namespace MessenPP
 
                 //3dAnfahrsequenz: Vertikal#################################
                 heidenhain.Add("; ANFAHREN SICHERHEITSEBENE");
-                heidenhain.Add("L Z" + Sichershöh_ge.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " R0 FMAX");
+                heidenhain.Add("L Z" + Sichershöh_ge.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " R0 FMAX");
 
                 //3dMesszyklus_Berechnungen:
                 heidenhain.Add("; BERECHNUNG DER ABWEICHUNG");
+                heidenhain.Add("CALL LBL200 ; BERECHNUNG DER ABWEICHUNG");
 
                 //3dMesszyklus_Ausgabeanweisungen:
                 heidenhain.Add("; TABELLE SCHREIBEN");
@@ -417,11 +419,11 @@ namespace MessenPP
                 {
                     heidenhain.Add("PLANE SPATIAL SPA+0 SPB+0 SPC+0 STAY");
                 }
-                heidenhain.Add("Q43 = Q42 - " + Math.Abs(winkel));
+                heidenhain.Add("Q43 = Q42 - " + Math.Abs(winkel).ToString(CultureInfo.InvariantCulture));
                 heidenhain.Add("CYCL DEF 13.0 ORIENTIERUNG");
                 heidenhain.Add("CYCL DEF 13.1 WINKELQ43");
                 heidenhain.Add(TasterOrientierung);
-                heidenhain.Add("Q900=180+" + winkel.ToString() + " ; FLAECHENWINKEL");
+                heidenhain.Add("Q900=180+" + winkel.ToString(CultureInfo.InvariantCulture) + " ; FLAECHENWINKEL");
                 heidenhain.Add("; ANFAHREN");
 
                 //Zyklusparameter für heidenhain
