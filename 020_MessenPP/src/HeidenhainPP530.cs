@@ -277,7 +277,7 @@ namespace MessenPP
 
                 if (ToolName != ToolName_Anpassen)
                 {
-                    ZeileGenerieren.Add("TOOL CALL " + ToolName + " Z S100");
+                    ZeileGenerieren.Add("TOOL CALL " + ToolName_Anpassen + " Z S100");
                     ZeileGenerieren.Add("CALL PGM " + FesterTncOrdnerDerZyklen + "201.cyc ; MESSTASTER ");
 
                     if (DatenModell.globalConfigHeidenhain.WerkzeugNameBeiDoppeltemToolCall)
