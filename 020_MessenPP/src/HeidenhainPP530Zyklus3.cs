@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.IO;
+using System.Globalization;
 
 using ZENLELIN;
 
@@ -364,7 +365,7 @@ namespace MessenPP
 
 
 
-                                resultListe.Add("Q743 = Q742 - " + Math.Abs(winkel_gradNEU1).ToString());
+                                resultListe.Add("Q743 = Q742 - " + Math.Abs(winkel_gradNEU1).ToString(CultureInfo.InvariantCulture));
 
 
 
@@ -374,22 +375,22 @@ namespace MessenPP
                                 resultListe.Add("CYCL DEF 13.0 ORIENTIERUNG");
                                 resultListe.Add("CYCL DEF 13.1 WINKEL" + "Q743");
                                 resultListe.Add(ausgabeOrientierung);
-                                resultListe.Add("Q600=180+" + winkel_gradNEU1.ToString() + " ; FLAECHENWINKEL");
+                                resultListe.Add("Q600=180+" + winkel_gradNEU1.ToString(CultureInfo.InvariantCulture) + " ; FLAECHENWINKEL");
                                 resultListe.Add("; ANFAHREN");
-                                resultListe.Add("L X" + _x2NEU.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " Y"
-                                    + _y2NEU.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " R0 FMAX");
+                                resultListe.Add("L X" + _x2NEU.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " Y"
+                                    + _y2NEU.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " R0 FMAX");
                                 resultListe.Add("L Z"
-                                    + (Offset1).ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " R0 FMAX");
-                                resultListe.Add("L X" + _x2.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " Y"
-                                    + _y2.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " Z"
-                                    + _z2.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " FMAX");
+                                    + (Offset1).ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " R0 FMAX");
+                                resultListe.Add("L X" + _x2.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " Y"
+                                    + _y2.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " Z"
+                                    + _z2.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " FMAX");
                                 resultListe.Add("; ZYKLUSPARAMETER");
-                                resultListe.Add("FN0: Q810=" + _x2NEGNORM.ToString() + " ; X-Vektor");
-                                resultListe.Add("FN0: Q811=" + _y2NEGNORM.ToString() + " ; Y-Vektor");
-                                resultListe.Add("FN0: Q812=" + _z2NEGNORM.ToString() + " ; Z-vektor");
-                                resultListe.Add("FN0: Q713=" + normABweichungRelX.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " ; X");
-                                resultListe.Add("FN0: Q714=" + normABweichungRelY.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " ; Y");
-                                resultListe.Add("FN0: Q715=" + normABweichungRelZ.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " ; Z");
+                                resultListe.Add("FN0: Q810=" + _x2NEGNORM.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; X-Vektor");
+                                resultListe.Add("FN0: Q811=" + _y2NEGNORM.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; Y-Vektor");
+                                resultListe.Add("FN0: Q812=" + _z2NEGNORM.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; Z-vektor");
+                                resultListe.Add("FN0: Q713=" + normABweichungRelX.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; X");
+                                resultListe.Add("FN0: Q714=" + normABweichungRelY.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; Y");
+                                resultListe.Add("FN0: Q715=" + normABweichungRelZ.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; Z");
                                 resultListe.Add("; MESSZYKLUS 2D");
                                 resultListe.Add("Q703=Q713+(Q816*(Q810*-1))");
                                 resultListe.Add("Q704=Q714+(Q816*(Q811*-1))");
@@ -403,7 +404,7 @@ namespace MessenPP
                                 resultListe.Add("LBL 200)");
                                 resultListe.Add("FN 11: IF +Q811 GT +0 GOTO LBL 713 ");
                                 resultListe.Add("LBL 200)");
-                                resultListe.Add("FN 11: IF +Q812 LT +0 GOTO LBL 714 ");
+                                resultListe.Add("FN 12: IF +Q812 LT +0 GOTO LBL 714 ");
                                 resultListe.Add("LBL 200)");
                                 resultListe.Add("CALL LBL 715)");
                                 resultListe.Add("LBL 710)");
@@ -437,12 +438,12 @@ namespace MessenPP
                                 resultListe.Add("LBL0");
                                 resultListe.Add("CALL LBL 200)");
                                 resultListe.Add("LBL 715)");
-                                resultListe.Add("L X" + _x2.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " Y"
-                                    + _y2.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " Z"
-                                    + _z2.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " FMAX");
+                                resultListe.Add("L X" + _x2.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " Y"
+                                    + _y2.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " Z"
+                                    + _z2.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " FMAX");
                                 resultListe.Add("; ANFAHREN SICHERHEITSEBENE");
                                 resultListe.Add("L Z"
-                                    + (Offset1).ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " R0 FMAX");
+                                    + (Offset1).ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " R0 FMAX");
                                 resultListe.Add("; Q PARAMETER SOLL WERTE");
                                 resultListe.Add("; BERECHNUNG DER ABWEICHUNG");
                                 resultListe.Add("Q712=Q712-Q717+Q816");
