@@ -577,7 +577,7 @@ namespace MessenPP
                 //Tatser Wechsel wenn es einen gibt wird hier ein TOOL CALL ausgegeben
                 if (mTasterName != mTasterNameTMP)
                 {
-                    myoutListe.Add("TOOL CALL " + mTasterName + " Z S100");
+                    myoutListe.Add("TOOL CALL " + mTasterNameTMP + " Z S100");
                     myoutListe.Add("SEL CYCLE \"" + DatenModell.globalConfigHeidenhain.FesterTncOrdnerDerZyklen + "201.cyc\"");
                     if (DatenModell.globalConfigHeidenhain.WerkzeugNameBeiDoppeltemToolCall == true)
                     {
