@@ -166,7 +166,7 @@ namespace MessenPP
                     #endregion
 
                     //für letzten Punkt noch mal hoch
-                    if (index == data.MesspunktListe.Count)
+                    if (index == mpunkte.Count)
                     {
                         roeders_events.Add("MOVE Z" + (zebene).ToString(format, fmp));
                     }
