@@ -87,7 +87,7 @@ namespace MessenPP
             //Kreiert Tabelle vor Beginn der Messung
             double matrixSize = (calSphereHstep * calSphereVstep + 2);
             matrixLines.Add(string.Format("N WRITE({0},\"MATRIXTAB\", \"\" << \"" + matrixSize + "\")", variablenName));
-            matrixLines.Add(string.Format("N WRITE({0},\"MATRIXTAB\", \"\" << \"" + calSphereBaseRadius + "\")", variablenName));
+            matrixLines.Add(string.Format("N WRITE({0},\"MATRIXTAB\", \"\" << \"" + calSphereBaseRadius.ToString(nbfi) + "\")", variablenName));
 
             matrixLines.Add(("N ; Header End"));
 
