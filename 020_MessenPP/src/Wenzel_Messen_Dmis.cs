@@ -121,7 +121,7 @@ using DatenModell;
                     ID = "L" + (9000 + point_counter);
 
                     Zeilen.Add("$$ Punkt messen");
-                    Zeilen.Add("FA(" + ID + ")=FEAT/POINT,CART," + X + "," + Y + "," + Z + "$");
+                    Zeilen.Add("F(" + ID + ")=FEAT/POINT,CART," + X + "," + Y + "," + Z + "$");
                     Zeilen.Add(I + "," + J + "," + K);
                     Zeilen.Add("MEAS/POINT,F(" + ID + "),1");
                     Zeilen.Add("PTMEAS/CART," + X + "," + Y + "," + Z + "," + I + "," + J + "," + K);

@@ -243,7 +243,7 @@ namespace MessenPP.Tests
             Assert.Equal("DMISMN/'W.dmi'", programm[0]);
             Assert.Contains("SNSLCT/SA(T3MM),1", programm);
             Assert.Contains("SNSET/APPRCH,3.5000", programm);
-            enthältFolge(programm, "FA(L9002)=FEAT/POINT,CART,20.0000,-4.0000,1.5000$", "1.0000,0.0000,0.0000",
+            enthältFolge(programm, "F(L9002)=FEAT/POINT,CART,20.0000,-4.0000,1.5000$", "1.0000,0.0000,0.0000",
                 "MEAS/POINT,F(L9002),1", "PTMEAS/CART,20.0000,-4.0000,1.5000,1.0000,0.0000,0.0000", "ENDMES");
             Assert.Equal("ENDFIL", programm.Last());
         }
