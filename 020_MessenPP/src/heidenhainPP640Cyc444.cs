@@ -1,6 +1,7 @@
 using DatenModell;
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
@@ -386,7 +387,7 @@ namespace MessenPP
 
                 if (messtaster != messtasterAktuell)
                 {
-                    programCode.Add("TOOL CALL " + messtaster + " Z S100");
+                    programCode.Add("TOOL CALL " + messtasterAktuell + " Z S100");
                     programCode.Add("SEL CYCLE \"" + globalConfigHeidenhain.FesterTncOrdnerDerZyklen + @"201.cyc" + "\""); ;
                     if (globalConfigHeidenhain.WerkzeugNameBeiDoppeltemToolCall)
                     {
@@ -397,23 +398,24 @@ namespace MessenPP
                         programCode.Add("TOOL CALL " + " Z S100 DL-Q1116");//Standartwert anstelle des Messtaster Namens
                     }
                     MessageBox.Show("Achtung Messtaster wurde gewechselt bitte prüfen");
+                    messtaster = messtasterAktuell;
                 }
                 NrOfMessung++;
                 programCode.Add("; MESSPUNKT NR" + NrOfMessung.ToString() + " X" + Xfix.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " Y" + Yfix.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " Z" + Zfix.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter));
-                programCode.Add("FN0: Q780=" + messpunkt.MyTolerance.ToleranzMin.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " ; ToleranzMin");
-                programCode.Add("FN0: Q781=" + messpunkt.MyTolerance.ToleranzMax.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " ; ToleranzMax");
+                programCode.Add("FN0: Q780=" + messpunkt.MyTolerance.ToleranzMin.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; ToleranzMin");
+                programCode.Add("FN0: Q781=" + messpunkt.MyTolerance.ToleranzMax.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; ToleranzMax");
                 programCode.Add("; MESSDISTANZ= " + messweg.ToString());
                 programCode.Add("; ANFAHREN");
-                programCode.Add("L X" + Xfix2.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " Y" + Yfix2.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " Z" + Zraw.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " R0 FMAX");
-                programCode.Add("L X" + X.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " Y" + Y.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " Z" + Z.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " FMAX");
+                programCode.Add("L X" + Xfix2.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " Y" + Yfix2.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " Z" + Zraw.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " R0 FMAX");
+                programCode.Add("L X" + X.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " Y" + Y.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " Z" + Z.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " FMAX");
 
                 programCode.Add("; ZYKLUSPARAMETER");
-                programCode.Add("FN0: Q1110=" + Xroh.ToString() + " ; X-Vektor");
-                programCode.Add("FN0: Q1111=" + Yroh.ToString() + " ; Y-Vektor");
-                programCode.Add("FN0: Q1112=" + Zroh.ToString() + " ; Z-vektor");
-                programCode.Add("FN0: Q1013=" + Xfix.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " ; X");
-                programCode.Add("FN0: Q1014=" + Yfix.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " ; Y");
-                programCode.Add("FN0: Q1015=" + Zfix.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " ; Z");
+                programCode.Add("FN0: Q1110=" + Xroh.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; X-Vektor");
+                programCode.Add("FN0: Q1111=" + Yroh.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; Y-Vektor");
+                programCode.Add("FN0: Q1112=" + Zroh.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; Z-vektor");
+                programCode.Add("FN0: Q1013=" + Xfix.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; X");
+                programCode.Add("FN0: Q1014=" + Yfix.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; Y");
+                programCode.Add("FN0: Q1015=" + Zfix.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; Z");
                 programCode.Add("; MESSZYKLUS 3D PROBE 444");
                 programCode.Add("Q1010=Q151");
                 programCode.Add("Q1011=Q152");
@@ -424,7 +426,7 @@ namespace MessenPP
                 programCode.Add("Q1115=Q163");
                 programCode.Add("FN 18: SYSREAD Q1116 = ID350 NR11 ;Wirksamer Kugelradius");
                 programCode.Add("; ANFAHREN SICHERHEITSEBENE");
-                programCode.Add("L Z" + Zraw.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter) + " R0 FMAX");
+                programCode.Add("L Z" + Zraw.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " R0 FMAX");
                 programCode.Add("; TABELLE_1 SCHREIBEN");
                 if (!DatenModell.globalConfigHeidenhain.ErgebnissAusgabeInTabOderText)
                 {
