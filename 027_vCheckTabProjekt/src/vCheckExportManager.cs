@@ -766,6 +766,10 @@ namespace vCheckTabProjekt
                 }
                 catch
                 {
+                    foreach (var item in presetPunkteListe)
+                    {
+                        item.deleteTaster();
+                    }
                     presetPunkteListe.Clear();
                 }
             }
@@ -1039,7 +1043,7 @@ namespace vCheckTabProjekt
                 }
             }
 
-            if (Math.Round(radiusMax * 1000, 6) >= maxDimension)
+            if (Math.Round(2 * radiusMax * 1000, 6) >= maxDimension)
                 return true;
 
             return false;
