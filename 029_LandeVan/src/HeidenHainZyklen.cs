@@ -106,7 +106,7 @@ namespace LandeVan
             cycle.Add(" ;OPERATION_BEGINN TCH PROBE 4.0 MESSEN 3D");
             cycle.Add(" TCH PROBE 4.0 MESSEN 3D");
             cycle.Add(" TCH PROBE 4.1 Q" + myDaten.QParaErsterWert.ToString(setNfi()) + "");
-            cycle.Add(" TCH PROBE 4.2 IX" + myDaten.IX.ToString(setNfi()) + "IY" + myDaten.IY.ToString(setNfi()) + "IZ" + myDaten.IZ.ToString(setNfi()));
+            cycle.Add(" TCH PROBE 4.2 IX" + myDaten.IX.ToString(setNfi()) + " IY" + myDaten.IY.ToString(setNfi()) + " IZ" + myDaten.IZ.ToString(setNfi()));
             cycle.Add(" TCH PROBE 4.3 ABST" + myDaten.AbstandABST.ToString(setNfi()) + " F" + myDaten.VorschubMessen.ToString(setNfi()) + " MB" + myDaten.RueckWegMB.ToString(setNfi()) + " BEZUGSSYSTEM: " + myDaten.BezugSystem.ToString(setNfi()));
             cycle.Add(" ;OPERATION_END");
             return cycle.ToArray();
