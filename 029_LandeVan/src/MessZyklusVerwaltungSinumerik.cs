@@ -140,68 +140,68 @@ namespace LandeVan
 
 
          MenuItem MI11 = new MenuItem();
-         MI11.ToolTip = myImage1;
+         MI11.ToolTip = new Image { Source = myImage1.Source };
          MI11.Header = "977 NUT XY - NV";
          MI11.Click += MI_Click;
          contextMenu.Items.Add(MI11);
 
          MenuItem MI12 = new MenuItem();
-         MI12.ToolTip = myImage2;
+         MI12.ToolTip = new Image { Source = myImage2.Source };
          MI12.Header = "977 STEG XY - NV";
          MI12.Click += MI_Click;
          contextMenu.Items.Add(MI12);
 
          MenuItem MI13 = new MenuItem();
-         MI13.ToolTip = myImage3;
+         MI13.ToolTip = new Image { Source = myImage3.Source };
          MI13.Header = "977 RECHTECK INNEN - NV";
          MI13.Click += MI_Click;
          contextMenu.Items.Add(MI13);
 
          MenuItem MI14 = new MenuItem();
-         MI14.ToolTip = myImage4;
+         MI14.ToolTip = new Image { Source = myImage4.Source };
          MI14.Header = "977 RECHTECK AUSSEN - NV";
          MI14.Click += MI_Click;
          contextMenu.Items.Add(MI14);
 
          MenuItem MI15 = new MenuItem();
-         MI15.ToolTip = myImage5;
+         MI15.ToolTip = new Image { Source = myImage5.Source };
          MI15.Header = "977 BOHRUNG - NV";
          MI15.Click += MI_Click;
          contextMenu.Items.Add(MI15);
 
          MenuItem MI16 = new MenuItem();
-         MI16.ToolTip = myImage5;
+         MI16.ToolTip = new Image { Source = myImage5.Source };
          MI16.Header = "977 2 BOHRUNGEN - NV";
          MI16.Click += MI_Click;
          contextMenu.Items.Add(MI16);
 
          MenuItem MI17 = new MenuItem();
-         MI17.ToolTip = myImage6;
+         MI17.ToolTip = new Image { Source = myImage6.Source };
          MI17.Header = "977 WELLE - NV";
          MI17.Click += MI_Click;
          contextMenu.Items.Add(MI17);
 
          MenuItem MI18 = new MenuItem();
-         MI18.ToolTip = myImage9;
+         MI18.ToolTip = new Image { Source = myImage9.Source };
          MI18.Header = "978 FLAECHENPUNKT XYZ - NV";
          MI18.Click += MI_Click;
          contextMenu.Items.Add(MI18);
 
          MenuItem MI19 = new MenuItem();
-         MI19.ToolTip = myImage7;
+         MI19.ToolTip = new Image { Source = myImage7.Source };
          MI19.Header = "979 KREISSEGMENT INNEN - NV";
          MI19.Click += MI_Click;
          contextMenu.Items.Add(MI19);
 
          MenuItem MI20 = new MenuItem();
-         MI20.ToolTip = myImage8;
+         MI20.ToolTip = new Image { Source = myImage8.Source };
          MI20.Header = "979 KREISSEGMENT AUSSEN - NV";
          MI20.Click += MI_Click;
          contextMenu.Items.Add(MI20);
 
          MenuItem MI21 = new MenuItem();
 
-         MI21.ToolTip = myImage10;
+         MI21.ToolTip = new Image { Source = myImage10.Source };
          MI21.Header = "998 WINKEL - NV";
          MI21.Click += MI_Click;
          contextMenu.Items.Add(MI21);
