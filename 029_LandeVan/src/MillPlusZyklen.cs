@@ -635,7 +635,7 @@ namespace LandeVan
             myOutPutText.Add(" ;BEARBEITUNGSEBENE SCHWENKEN ZURÜCKSETZEN");
             string tmpOutPutText = NPrefix + " G7";
             if (valueL1 != 0)
-                tmpOutPutText = tmpOutPutText + " " + valueL1;
+                tmpOutPutText = tmpOutPutText + " L1=" + valueL1;
             myOutPutText.Add(tmpOutPutText);
 
             return myOutPutText.ToArray();
