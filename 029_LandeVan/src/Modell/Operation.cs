@@ -58,7 +58,7 @@ namespace LandeVan.Modell
 
         public override string ToString()
         {
-            return OperationsName + ": T - " + WerkzeugDerOP.WerkzeugName;
+            return OperationsName + ": T - " + WerkzeugDerOP?.WerkzeugName;
         }
 
         #region INCKomponent
