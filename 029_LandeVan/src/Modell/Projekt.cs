@@ -177,9 +177,10 @@ namespace LandeVan.Modell {
 		{
 			if (ControlChangeIsPossible(newcontrol))
 			{
+				bool steuerungGeändert = newcontrol != myMaschine.CurrentControl;
 				myMaschine.ChangeControl(newcontrol);
 				erstelleMesszyklenverwaltung(tV_Programm, nud_Anfahrweg, nud_Sicherheitsabstand );
-				ladeStandardHeaderAndFooter();
+				if (steuerungGeändert) ladeStandardHeaderAndFooter();
 				DataChanged?.Invoke(this, null);
 
 			}
