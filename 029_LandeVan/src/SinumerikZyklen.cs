@@ -604,7 +604,7 @@ namespace LandeVan
                 string s = NPrefix + " ;" + MVAR_Prefix + mydaten.S_MVAR;
                 s += " - Dieser Zyklus ist noch nicht definiert in der alten Steuerung, da Widersprüche zu neuer Version.";
                 listeZyklen.Add(s);
-                listeZyklen.Add(string.Format(NPrefix + " CYCLE979"));
+                listeZyklen.Add(string.Format(NPrefix + " ; CYCLE979"));
             }
             else
             {
