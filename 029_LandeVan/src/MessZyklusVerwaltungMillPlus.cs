@@ -194,56 +194,56 @@ namespace LandeVan
 
             // G620 NPV
             mi = new System.Windows.Controls.MenuItem();
-            mi.ToolTip = imgToolTip620;
+            mi.ToolTip = new Image { Source = imgToolTip620.Source };
             mi.Header = "G620 NPV Messen Winkel";
             mi.Click += MI_Click;
             contextMenu.Items.Add(mi);
 
             // G621 NPV
             mi = new System.Windows.Controls.MenuItem();
-            mi.ToolTip = imgToolTip621;
+            mi.ToolTip = new Image { Source = imgToolTip621.Source };
             mi.Header = "G621 NPV Messen Position";
             mi.Click += MI_Click;
             contextMenu.Items.Add(mi);
 
             // G622 NPV
             mi = new System.Windows.Controls.MenuItem();
-            mi.ToolTip = imgToolTip622;
+            mi.ToolTip = new Image { Source = imgToolTip622.Source };
             mi.Header = "G622 NPV Messen Ecke Außen";
             mi.Click += MI_Click;
             contextMenu.Items.Add(mi);
 
             // G623 NPV
             mi = new System.Windows.Controls.MenuItem();
-            mi.ToolTip = imgToolTip623;
+            mi.ToolTip = new Image { Source = imgToolTip623.Source };
             mi.Header = "G623 NPV Messen Ecke Innen";
             mi.Click += MI_Click;
             contextMenu.Items.Add(mi);
 
             // G626 NPV
             mi = new System.Windows.Controls.MenuItem();
-            mi.ToolTip = imgToolTip626;
+            mi.ToolTip = new Image { Source = imgToolTip626.Source };
             mi.Header = "G626 NPV Messen Rechteck Außen";
             mi.Click += MI_Click;
             contextMenu.Items.Add(mi);
 
             // G627 NPV
             mi = new System.Windows.Controls.MenuItem();
-            mi.ToolTip = imgToolTip627;
+            mi.ToolTip = new Image { Source = imgToolTip627.Source };
             mi.Header = "G627 NPV Messen Rechteck Innen";
             mi.Click += MI_Click;
             contextMenu.Items.Add(mi);
 
             // G628 NPV
             mi = new System.Windows.Controls.MenuItem();
-            mi.ToolTip = imgToolTip628;
+            mi.ToolTip = new Image { Source = imgToolTip628.Source };
             mi.Header = "G628 NPV Messen Kreis Aussen";
             mi.Click += MI_Click;
             contextMenu.Items.Add(mi);
 
             // G629 NPV
             mi = new System.Windows.Controls.MenuItem();
-            mi.ToolTip = imgToolTip629;
+            mi.ToolTip = new Image { Source = imgToolTip629.Source };
             mi.Header = "G629 NPV Messen Kreis Innen";
             mi.Click += MI_Click;
             contextMenu.Items.Add(mi);
@@ -254,7 +254,7 @@ namespace LandeVan
 
             // G631 Ebene Schieflage
             mi = new System.Windows.Controls.MenuItem();
-            mi.ToolTip = imgToolTip631;
+            mi.ToolTip = new Image { Source = imgToolTip631.Source };
             mi.Header = "G631 G7 Messen und Korrigieren Ebene-Schieflage";
             mi.Click += MI_Click;
             contextMenu.Items.Add(mi);
@@ -263,14 +263,14 @@ namespace LandeVan
           
             // G633 Winkel 2 Bohrungen
             mi = new System.Windows.Controls.MenuItem();
-            mi.ToolTip = imgToolTip633;
+            mi.ToolTip = new Image { Source = imgToolTip633.Source };
             mi.Header = "G633 NPV Messen Winkel 2 Bohrungen";
             mi.Click += MI_Click;
             contextMenu.Items.Add(mi);
 
             // G634 Mitte 4 Bohrungen
             mi = new System.Windows.Controls.MenuItem();
-            mi.ToolTip = imgToolTip634;
+            mi.ToolTip = new Image { Source = imgToolTip634.Source };
             mi.Header = "G634 NPV Messen Mitte 4 Bohrungen";
             mi.Click += MI_Click;
             contextMenu.Items.Add(mi);
