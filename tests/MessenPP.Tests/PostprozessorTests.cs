@@ -1,7 +1,9 @@
 using System;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Text.RegularExpressions;
+using System.Threading;
 using System.Xml.Linq;
 using DatenModell;
 using MessenPP.CalypsoZeiss;
@@ -129,6 +131,53 @@ namespace MessenPP.Tests
         }
 
         [Fact]
+        public void HeidenhainKalibrierungMitKugel640_TabellenzeilenWieDieTabwriteNummern()
+        {
+            string[] programm = ohneNummer(exportiere(new HeidenHainKalibrierenMitKugel640(), "K640.h"));
+            Assert.DoesNotContain(programm, z => z.StartsWith("FN 27: TABWRITE 0 "));
+            Assert.Equal(2, programm.Count(z => z == "FN 27: TABWRITE 3 / \"XS\" = Q1013"));
+            foreach (string datei in Directory.GetFiles(ordner, "*.Tab"))
+            {
+                string[] tab = lies(Path.GetFileName(datei));
+                Assert.Equal(new[] { "1", "2", "3", "[END]" }, tab.Skip(tab.Length - 4).Select(z => z.TrimEnd()));
+            }
+        }
+
+        [Theory]
+        [InlineData(typeof(HeidenhainPP430), "CALL LBL200 ; BERECHNUNG DER ABWEICHUNG")]
+        [InlineData(typeof(HeidenhainPP530Zyklus3), "FN 12: IF +Q812 LT +0 GOTO LBL 714 ")]
+        public void HeidenhainJePunktAbweichungBerechnenUndRichtungsSprung(Type pp, string zeile)
+        {
+            Assert.Contains(zeile, ohneNummer(exportiere((IPP)Activator.CreateInstance(pp), "H.h")));
+        }
+
+        public static TheoryData<IPP, string> NcProgramme => new TheoryData<IPP, string>
+        {
+            { new HeidenhainPP430(), "H430.h" }, { new HeidenhainPP530Zyklus3(), "Z3.h" }, { new HeidenhainPP640Cyc444(), "C444.h" },
+            { new AndronicPP(), "A.PRB" }, { new SinumericMatrixGenerator(), "M.mpf" },
+        };
+
+        [Theory, MemberData(nameof(NcProgramme))]
+        public void NcProgrammeSchreibenZahlenMitPunktAuchInDeutscherKultur(IPP pp, string dateiname)
+        {
+            CultureInfo kultur = CultureInfo.CurrentCulture;
+            double kugelradius = globalConfigAndronic.KalibrierkugelRadius;
+            globalConfigAndronic.KalibrierkugelRadius = 12.5;
+            try
+            {
+                Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture;
+                string[] mitPunkt = exportiere(pp, dateiname).Select(z => z.Split(';')[0]).ToArray();
+                Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+                Assert.Equal(mitPunkt, exportiere(pp, dateiname).Select(z => z.Split(';')[0]));
+            }
+            finally
+            {
+                Thread.CurrentThread.CurrentCulture = kultur;
+                globalConfigAndronic.KalibrierkugelRadius = kugelradius;
+            }
+        }
+
+        [Fact]
         public void Sinumerik_DurchnummeriertMitSollwertenUndToleranz()
         {
             string[] zeilen = exportiere(new SinumericPP(), "S.mpf");
@@ -152,6 +201,14 @@ namespace MessenPP.Tests
             enthältFolge(programm, "MOVE Z13.0000", "MOVE X23.5000 Y-4.0000", "MOVE X23.5000 Y-4.0000 Z1.5000",
                 "TOUCH X20.0000 Y-4.0000 Z1.5000 -MNo=2 -CNo=2 -C=\"MESSPUNKT NR2\"", "MOVE X23.5000 Y-4.0000 Z1.5000");
             Assert.Equal("M30", programm.Last());
+        }
+
+        [Fact]
+        public void RoedersNc_FährtVorDemAblegenJedesTastersAufDieSicherheitsebene()
+        {
+            string[] programm = exportiere(Projekt.Erzeugen("T2MM"), new RoedersNcPP(), "R.tab");
+            string[] ablegen = { "MOVE Z13.0000", "TOUCHOFF", "SP", "SH", "Putprobe" };
+            Assert.Equal(2, Enumerable.Range(0, programm.Length).Count(i => programm.Skip(i).Take(ablegen.Length).SequenceEqual(ablegen)));
         }
 
         [Fact]
