@@ -53,6 +53,19 @@ namespace DatenModell.Tests
         }
 
         [Fact]
+        public void Fehlt_die_benannte_Arbeitsebene_in_der_Datei_wird_sie_aus_dem_Projekt_neu_erzeugt()
+        {
+            MessProjekt projekt = ProjektMitZweiPunkten();
+            MessProjektSerialisierer.Serialize(projekt, Path.Combine(Szene.Ordner, "Projekt.txt"));
+            VisiHost.Reset();
+
+            Messpunkt vorher = projekt.MesspunktListe[0];
+            Messpunkt nachher = MessProjektSerialisierer.Deserialize_Minimum_ForPPs(Path.Combine(Szene.Ordner, "Projekt.nmp")).MesspunktListe[0];
+            Assert.Equal(new[] { vorher.X_FlächenPunktRelInMillimeter, vorher.Y_FlächenPunktRelInMillimeter, vorher.Z_FlächenPunktRelInMillimeter },
+                new[] { nachher.X_FlächenPunktRelInMillimeter, nachher.Y_FlächenPunktRelInMillimeter, nachher.Z_FlächenPunktRelInMillimeter });
+        }
+
+        [Fact]
         public void Projekt_ohne_Messpunkte_wird_nicht_gespeichert()
         {
             Szene.Werkstück();
