@@ -68,6 +68,13 @@ namespace LandeVan.Tests
         }
 
         [Fact]
+        public void Heidenhain4Messen3DTrenntDieInkrementellenAchsen()
+        {
+            string[] zyklus = HeidenHainZyklen.erzeugeZyklenDaten(new DatenTchProbe4 { IX = 1, IY = -2, IZ = 0.5 });
+            Assert.Contains(" TCH PROBE 4.2 IX1 IY-2 IZ0.5", zyklus);
+        }
+
+        [Fact]
         public void MillPlusG621PositionMitNullpunktVerschiebung()
         {
             var p = Messpunkt(10, 0, -5, 0, -1, 0);
