@@ -140,7 +140,7 @@ namespace MessenPP
                 double anfahrAbstand = P.Anfahrlaenge_mm;
                 double m_halteflaecheZ = P.Werkstueck.Zmax;
                 double sicherheitsEbene = P.SicherheitsEbene;
-                double toolRadius = P.CurrentTaster.Tasterradius_in_mm * 2;
+                double toolDurchmesser = P.CurrentTaster.Tasterradius_in_mm * 2;
 
                 double norrnVectorX = P.X_NormVector_Rel;
                 double norrnVectorY = P.Y_NormVector_Rel;
@@ -150,14 +150,14 @@ namespace MessenPP
 
 
                 //  erster PUnkt,  anfahrpunkt  vor P+N*Anfahrlänge
-                double kugelMittelpunktX =  kalibrierX + P.X_NormVector_Rel * anfahrAbstand + P.X_NormVector_Rel * toolRadius * 0.5;
-                double kugelMittelpunktY =  kalibrierY + P.Y_NormVector_Rel * anfahrAbstand + P.Y_NormVector_Rel * toolRadius * 0.5;
-                double kugelMittelpunktZ = kalibrierZ + P.Z_NormVector_Rel * anfahrAbstand + P.Z_NormVector_Rel * toolRadius * 0.5;
+                double kugelMittelpunktX =  kalibrierX + P.X_NormVector_Rel * anfahrAbstand + P.X_NormVector_Rel * toolDurchmesser * 0.5;
+                double kugelMittelpunktY =  kalibrierY + P.Y_NormVector_Rel * anfahrAbstand + P.Y_NormVector_Rel * toolDurchmesser * 0.5;
+                double kugelMittelpunktZ = kalibrierZ + P.Z_NormVector_Rel * anfahrAbstand + P.Z_NormVector_Rel * toolDurchmesser * 0.5;
 
                 //  zweiter PUnkt, antastpunkt     Kugelmittelpunkt -0,5mm
                 double toolAbtastPunktX = kugelMittelpunktX;
                 double toolAbtastPunktY = kugelMittelpunktY;
-                double toolAbtastPunktZ = kugelMittelpunktZ - toolRadius * 0.5f;
+                double toolAbtastPunktZ = kugelMittelpunktZ - toolDurchmesser * 0.5f;
 
 
                 //  dritter PUnkt, antastweg     P+N*Antastweg
@@ -231,7 +231,7 @@ namespace MessenPP
             iPointCounter = 1;
             foreach (Messpunkt P in data.MesspunktListe)
             {
-                double toolRadius = P.CurrentTaster.Tasterradius_in_mm * 2;
+                double toolDurchmesser = P.CurrentTaster.Tasterradius_in_mm * 2;
                 double anfahrAbstand = P.Anfahrlaenge_mm;
                 double m_halteflaecheZ = P.Werkstueck.Zmax;
                 double sicherheitsEbene = P.SicherheitsEbene;
@@ -245,14 +245,14 @@ namespace MessenPP
 
 
                 //  erster PUnkt,  anfahrpunkt  vor P+N*Anfahrlänge
-                double kugelMittelpunktX = P.X_FlächenPunktRelInMillimeter + P.X_NormVector_Rel * anfahrAbstand + P.X_NormVector_Rel * toolRadius * 0.5;
-                double kugelMittelpunktY = P.Y_FlächenPunktRelInMillimeter + P.Y_NormVector_Rel * anfahrAbstand + P.Y_NormVector_Rel * toolRadius * 0.5;
-                double kugelMittelpunktZ = P.Z_FlächenPunktRelInMillimeter + P.Z_NormVector_Rel * anfahrAbstand + P.Z_NormVector_Rel * toolRadius * 0.5;
+                double kugelMittelpunktX = P.X_FlächenPunktRelInMillimeter + P.X_NormVector_Rel * anfahrAbstand + P.X_NormVector_Rel * toolDurchmesser * 0.5;
+                double kugelMittelpunktY = P.Y_FlächenPunktRelInMillimeter + P.Y_NormVector_Rel * anfahrAbstand + P.Y_NormVector_Rel * toolDurchmesser * 0.5;
+                double kugelMittelpunktZ = P.Z_FlächenPunktRelInMillimeter + P.Z_NormVector_Rel * anfahrAbstand + P.Z_NormVector_Rel * toolDurchmesser * 0.5;
 
                 //  zweiter PUnkt, antastpunkt     Kugelmittelpunkt -0,5mm
                 double toolAbtastPunktX = kugelMittelpunktX;
                 double toolAbtastPunktY = kugelMittelpunktY;
-                double toolAbtastPunktZ = kugelMittelpunktZ - toolRadius * 0.5f;
+                double toolAbtastPunktZ = kugelMittelpunktZ - toolDurchmesser * 0.5f;
 
 
                 //  dritter PUnkt, anfahrpunkt     P+N*Anfahrlänge
