@@ -54,9 +54,9 @@ namespace DatenModell
 
                 //Maße/Determinieren
                 myBB.ApplyMatrix();
-                myWerkstück.Xmin = (double)Math.Round(myBB.Data.X * 1000, globalConfigSystem.AnzahlKommastellenBeiMilimeter);
-                myWerkstück.Ymin = (double)Math.Round(myBB.Data.Y * 1000, globalConfigSystem.AnzahlKommastellenBeiMilimeter);
-                myWerkstück.Zmin = (double)Math.Round(myBB.Data.Z * 1000, globalConfigSystem.AnzahlKommastellenBeiMilimeter);
+                myWerkstück.Xmin = Math.Round(myBB.Data.X * 1000, globalConfigSystem.AnzahlKommastellenBeiMilimeter);
+                myWerkstück.Ymin = Math.Round(myBB.Data.Y * 1000, globalConfigSystem.AnzahlKommastellenBeiMilimeter);
+                myWerkstück.Zmin = Math.Round(myBB.Data.Z * 1000, globalConfigSystem.AnzahlKommastellenBeiMilimeter);
 
                 bb_2 = visi.Result.Item(2);
 
@@ -66,9 +66,9 @@ namespace DatenModell
                 //Maße/Determinieren
                 bb_2.ApplyMatrix();
                 
-                myWerkstück.Xmax = (double)Math.Round(bb_2.Data.X * 1000, globalConfigSystem.AnzahlKommastellenBeiMilimeter);
-                myWerkstück.Ymax = (double)Math.Round(bb_2.Data.Y * 1000, globalConfigSystem.AnzahlKommastellenBeiMilimeter);
-                myWerkstück.Zmax = (double)Math.Round(bb_2.Data.Z * 1000, globalConfigSystem.AnzahlKommastellenBeiMilimeter);
+                myWerkstück.Xmax = Math.Round(bb_2.Data.X * 1000, globalConfigSystem.AnzahlKommastellenBeiMilimeter);
+                myWerkstück.Ymax = Math.Round(bb_2.Data.Y * 1000, globalConfigSystem.AnzahlKommastellenBeiMilimeter);
+                myWerkstück.Zmax = Math.Round(bb_2.Data.Z * 1000, globalConfigSystem.AnzahlKommastellenBeiMilimeter);
             }
             return myWerkstück;
         }

@@ -253,56 +253,56 @@ namespace MessenPP
                                 if (nennervektorX.Equals(0.0) && yn.Equals(0.0))
                                 {
                                     dreigroesseX = 0f;
-                                    nennervektorX = (double)1.0;
+                                    nennervektorX = 1.0;
                                 }
 
                                 double Xx1Neu = 1;
                                 double Xy1Neu = 0;
                                 double Xz1Neu = 0;
 
-                                double winkelGradRadNEU2 = (double)((nennervektorX * Xx1Neu) + ((double)yn * Xy1Neu) + (dreigroesseX * Xz1Neu)) / (double)(Math.Sqrt(Math.Pow((double)nennervektorX, 2) + Math.Pow((double)yn, 2) + Math.Pow((double)dreigroesseX, 2)) * Math.Sqrt(Math.Pow((double)Xx1Neu, 2) + Math.Pow((double)Xy1Neu, 2) + Math.Pow((double)Xz1Neu, 2)));
+                                double winkelGradRadNEU2 = ((nennervektorX * Xx1Neu) + (yn * Xy1Neu) + (dreigroesseX * Xz1Neu)) / (Math.Sqrt(Math.Pow(nennervektorX, 2) + Math.Pow(yn, 2) + Math.Pow(dreigroesseX, 2)) * Math.Sqrt(Math.Pow(Xx1Neu, 2) + Math.Pow(Xy1Neu, 2) + Math.Pow(Xz1Neu, 2)));
 
-                                var winkel_bogenMassNEU1 = (double)Math.Acos((double)winkelGradRadNEU2);
+                                var winkel_bogenMassNEU1 = Math.Acos(winkelGradRadNEU2);
 
-                                var winkel_gradNEU1 = (double)winkel_bogenMassNEU1 / (double)(Math.PI / (double)180);
+                                var winkel_gradNEU1 = winkel_bogenMassNEU1 / (Math.PI / 180);
 
 
-                                if ((double)nennervektorX > (double)0 && (double)yn > (double)0)
+                                if (nennervektorX > 0 && yn > 0)
                                 {
                                     winkel_gradNEU1 = winkel_gradNEU1 - 0;
                                 }
 
-                                if ((double)nennervektorX < (double)0 && (double)yn > (double)0)
+                                if (nennervektorX < 0 && yn > 0)
                                 {
                                     winkel_gradNEU1 = winkel_gradNEU1 - 0;
                                 }
 
-                                if ((double)nennervektorX < (double)0 && (double)yn < (double)0)
+                                if (nennervektorX < 0 && yn < 0)
                                 {
                                     winkel_gradNEU1 = 360 - winkel_gradNEU1;
                                 }
 
-                                if ((double)nennervektorX > (double)0 && (double)yn < (double)0)
+                                if (nennervektorX > 0 && yn < 0)
                                 {
                                     winkel_gradNEU1 = 360 - winkel_gradNEU1;
                                 }
 
-                                if ((double)nennervektorX > (double)0 && (double)yn == (double)0)
+                                if (nennervektorX > 0 && yn == 0)
                                 {
                                     winkel_gradNEU1 = winkel_gradNEU1 - 0;
                                 }
 
-                                if ((double)nennervektorX == (double)0 && (double)yn > (double)0)
+                                if (nennervektorX == 0 && yn > 0)
                                 {
                                     winkel_gradNEU1 = winkel_gradNEU1 - 0;
                                 }
 
-                                if ((double)nennervektorX < (double)0 && (double)yn == (double)0)
+                                if (nennervektorX < 0 && yn == 0)
                                 {
                                     winkel_gradNEU1 = winkel_gradNEU1 - 0;
                                 }
 
-                                if ((double)nennervektorX == (double)0 && (double)yn < (double)0)
+                                if (nennervektorX == 0 && yn < 0)
                                 {
                                     winkel_gradNEU1 = 360 - winkel_gradNEU1;
                                 }
@@ -317,14 +317,14 @@ namespace MessenPP
                                 dreigroesseY = 0.0;
                                 double normV = temp.Z_NormVector_Rel;
                                 spindelwinkel = 0.0;
-                                if (nennervektorY2 >= (double)0)
+                                if (nennervektorY2 >= 0)
                                 {
                                     spindelwinkel = 0.0;
                                     double Y1 = 0.0;
-                                    double Y2 = (double)1.0;
+                                    double Y2 = 1.0;
                                     double Y3 = -0.0;
-                                    spindelwinkel = (double)((nennervektorX2 * Y1) + ((double)nennervektorY2 * Y2) + (dreigroesseY * Y3)) / (double)(Math.Sqrt(Math.Pow((double)nennervektorX2, 2) + Math.Pow(nennervektorY2, 2) + Math.Pow(dreigroesseY, 2)) * Math.Sqrt(Math.Pow(Y1, 2) + Math.Pow(Y2, 2) + Math.Pow(Y3, 2)));
-                                    spindelwinkel = Math.Round((double)Math.Acos(winkelGradRadNEU2) * (double)180 / Math.PI, 2);
+                                    spindelwinkel = ((nennervektorX2 * Y1) + (nennervektorY2 * Y2) + (dreigroesseY * Y3)) / (Math.Sqrt(Math.Pow(nennervektorX2, 2) + Math.Pow(nennervektorY2, 2) + Math.Pow(dreigroesseY, 2)) * Math.Sqrt(Math.Pow(Y1, 2) + Math.Pow(Y2, 2) + Math.Pow(Y3, 2)));
+                                    spindelwinkel = Math.Round(Math.Acos(winkelGradRadNEU2) * 180 / Math.PI, 2);
 
 
                                 }
@@ -333,8 +333,8 @@ namespace MessenPP
                                     double X1 = 0;
                                     double X2 = -1;
                                     double X3 = 0;
-                                    spindelwinkel = (double)((nennervektorX2 * X1) + ((double)nennervektorY2 * X2) + (dreigroesseY * X3)) / (double)(Math.Sqrt(Math.Pow((double)nennervektorX2, 2) + Math.Pow(nennervektorY2, 2) + Math.Pow(dreigroesseY, 2)) * Math.Sqrt(Math.Pow(X1, 2) + Math.Pow(X2, 2) + Math.Pow(X3, 2)));
-                                    spindelwinkel = Math.Round((double)Math.Acos(winkelGradRadNEU2) * (double)180 / Math.PI, 2);
+                                    spindelwinkel = ((nennervektorX2 * X1) + (nennervektorY2 * X2) + (dreigroesseY * X3)) / (Math.Sqrt(Math.Pow(nennervektorX2, 2) + Math.Pow(nennervektorY2, 2) + Math.Pow(dreigroesseY, 2)) * Math.Sqrt(Math.Pow(X1, 2) + Math.Pow(X2, 2) + Math.Pow(X3, 2)));
+                                    spindelwinkel = Math.Round(Math.Acos(winkelGradRadNEU2) * 180 / Math.PI, 2);
 
                                     spindelwinkel = 180 - spindelwinkel;
 
