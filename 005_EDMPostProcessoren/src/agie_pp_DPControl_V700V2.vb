@@ -20,8 +20,8 @@ Public Class agie_pp_DPControl_V700V2
 #Region "Constructors"
 
     ''' <summary>
-    ''' The point counter is reset only when an instance is created. exportierePP resets the tool
-    ''' counter but not this one, while shapes number points from 1 on every call.
+    ''' The point counter is reset when an instance is created and again by exportierePP, like the
+    ''' tool counter, because shapes number points from 1 on every call.
     ''' </summary>
     Sub New()
 
@@ -48,6 +48,7 @@ Public Class agie_pp_DPControl_V700V2
     Public Function exportierePP(ByVal gewählteElektroden As System.Collections.Generic.List(Of ElektrodenDaten), ByVal myWerkstueckNeutralListe As System.Collections.Generic.List(Of Werkstueck), ByVal filename As String) As System.Collections.Generic.List(Of FileInfo) Implements EDM_PP.exportierePP
         'zaehler bei neuem Export auf Eins setzen
         Functions.zaehlerfuerEleMenge = 1
+        Functions.zaehlerfuerPoints = 1
         ' Sicherstellung das die Liste immer leer vorliegt
         Dim mySavePPXliste As New System.Collections.Generic.List(Of FileInfo)
         ' Test ob Ausgabe in Dateipfad oder in Verzeichnis erfolgt
@@ -63,6 +64,7 @@ Public Class agie_pp_DPControl_V700V2
             ' The file at filename is created or overwritten, and its declaration names
             ' windows-1252. WriteStartDocument(True) adds standalone="yes".
             Dim writer As New System.Xml.XmlTextWriter(filename, Encoding.GetEncoding(1252))
+            Try
 
             'ecriture (génération à la volée) du fichier
             writer.WriteStartDocument(True)
@@ -115,6 +117,11 @@ Public Class agie_pp_DPControl_V700V2
             writer.WriteEndElement()
             writer.WriteEndDocument()
             writer.Close()
+            Catch
+                writer.Close()
+                File.Delete(filename)
+                Throw
+            End Try
             mySavePPXliste.Add(New FileInfo(filename))
         End If
 
@@ -149,10 +156,10 @@ Public Class agie_pp_DPControl_V700V2
         ' NaN.
         Dim myWinkel1 As Double = System.Math.Acos(dz / D) * 180 / System.Math.PI
         Dim myWinkel2 As Double = System.Math.Acos(dz / D)
-        ' Atan of dy/dx in degrees lies between -90 and 90, so opposite directions such as (1,1)
-        ' and (-1,-1) both give 45. With dx = 0 the result is 90 or -90 when dy is not 0, and NaN
-        ' when both are 0.
-        Dim myWinkel3 As Double = System.Math.Atan(dy / dx) * 180 / System.Math.PI
+        ' Atan2 of dy and dx in degrees lies between -180 and 180, so opposite directions such as
+        ' (1,1) and (-1,-1) give 45 and -135. With dx = 0 the result is 90 or -90 when dy is not
+        ' 0, and 0 when both are 0.
+        Dim myWinkel3 As Double = System.Math.Atan2(dy, dx) * 180 / System.Math.PI
         Dim myWinkel4 As Double = System.Math.Atan(dy / dx)
         ' This is the distance by which the Positiv point lies past Koordinaten1. That branch also
         ' writes it as FromDistance.
@@ -1609,15 +1616,24 @@ Public Class agie_pp_DPControl_V700V2
         ' Point numbers come from the shared counter and advance only for entries with at least
         ' one pass. Shapes count every entry of a name, so the two numberings agree only when
         ' every entry has at least one pass.
+        Dim myNProcessingList As New NamePrüfer
         For index = 0 To elektrodenListe.Count - 1
-            If elektrodenListe(index).WorkTyp.AnzahlschlichtElektroden > 0 Or elektrodenListe(index).WorkTyp.AnzahlvorschlichtElektroden > 0 Or elektrodenListe(index).WorkTyp.AnzahlPolishElektroden > 0 Or elektrodenListe(index).WorkTyp.AnzahlschruppElektroden > 0 Then
+            myNProcessingList.Add(elektrodenListe(index))
+        Next
+        ' Points are written grouped by name in the order of myUniqueList, as the shapes number them.
+        For Each element In myNProcessingList.myUniqueList
+            For index = 0 To elektrodenListe.Count - 1
+                If elektrodenListe(index).Name = element.Name Then
+                    If elektrodenListe(index).WorkTyp.AnzahlschlichtElektroden > 0 Or elektrodenListe(index).WorkTyp.AnzahlvorschlichtElektroden > 0 Or elektrodenListe(index).WorkTyp.AnzahlPolishElektroden > 0 Or elektrodenListe(index).WorkTyp.AnzahlschruppElektroden > 0 Then
 #Disable Warning BC42016 ' Konvertierung von "Integer" in "String".
-                ' The integer counter converts implicitly to the String parameter pID, giving
-                ' plain digits.
-                definiereAgieXMLPoints(Functions.zaehlerfuerPoints, elektrodenListe(index), writer)
+                        ' The integer counter converts implicitly to the String parameter pID, giving
+                        ' plain digits.
+                        definiereAgieXMLPoints(Functions.zaehlerfuerPoints, elektrodenListe(index), writer)
 #Enable Warning BC42016 ' Konvertierung von "Integer" in "String".
-                Functions.zaehlerfuerPoints = Functions.zaehlerfuerPoints + 1
-            End If
+                        Functions.zaehlerfuerPoints = Functions.zaehlerfuerPoints + 1
+                    End If
+                End If
+            Next
         Next
     End Sub
 #End Region
@@ -1726,10 +1742,14 @@ Public Class agie_pp_DPControl_V700V2
             'ShapeNummer in die Liste eintragen
             For index2 = 0 To elektrodenListe.Count - 1
                 If elektrodenListe(index2).Name = element.Name Then
-                    ' Writing element back into every entry with the same name makes its start
-                    ' values and shape number visible to the loop below. It also changes the list
-                    ' the caller passed in, and those entries then all carry the data of element.
-                    elektrodenListe(index2) = element
+                    ' Copying the start values and shape number of element into every entry with
+                    ' the same name makes them visible to the loop below. It also changes these
+                    ' values in the list the caller passed in; the other data of each entry stays.
+                    Dim eintrag = elektrodenListe(index2)
+                    eintrag.StartwertPoints = element.StartwertPoints
+                    eintrag.StartwertTools = element.StartwertTools
+                    eintrag.ShapeNummer = element.ShapeNummer
+                    elektrodenListe(index2) = eintrag
                 End If
             Next
         Next
