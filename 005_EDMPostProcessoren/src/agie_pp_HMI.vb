@@ -23,9 +23,8 @@ Public Class agie_pp_HMI
 
         nbfi = New NumberFormatInfo
         nbfi.CurrencyDecimalSeparator = "."
-        ' The point counter is set only here and is not reset in exportierePP. A second export
-        ' on the same instance therefore continues point numbers where the first export
-        ' stopped.
+        ' The point counter is set here and set back to 1 at the start of every export in
+        ' exportierePP, so each export numbers its points from 1.
         zaehlerfuerPoints = 1
 
     End Sub
@@ -44,6 +43,7 @@ Public Class agie_pp_HMI
         ' Tool numbers restart at 1 on every export. createAgieXMLJShapes also starts its tool
         ' ranges at 1, so the Tool N values and the shape tool ranges match.
         zaehlerfuerEleMenge = 1
+        zaehlerfuerPoints = 1
         Dim myFilesString As New List(Of FileInfo)
 
         ' In VB, comparing a string with Nothing treats Nothing as "". Both a null and an
@@ -57,6 +57,7 @@ Public Class agie_pp_HMI
             ' The file is written in code page 1252, and the XML declaration names that
             ' encoding.
             Dim writer As New XmlTextWriter(filename, System.Text.Encoding.GetEncoding(1252))
+            Try
 
             ' Passing True writes standalone="yes" into the declaration.
             writer.WriteStartDocument(True)
@@ -116,7 +117,9 @@ Public Class agie_pp_HMI
             writer.WriteEndDocument()
             ' If any earlier step throws, the exception propagates and nothing is returned.
             ' The partly written file stays on disk.
+            Finally
             writer.Close()
+            End Try
 
 
             myFilesString.Add(New FileInfo(filename))
@@ -146,10 +149,10 @@ Public Class agie_pp_HMI
         ' it is 90. With a length of 0 it is NaN, and it is then written as "NaN".
         Dim myWinkelB As Double = Math.Acos((z) / myLaenge) * 180 / Math.PI
         Dim myWinkel As Double = Math.Acos((z) / myLaenge)
-        ' This is the angle in the XY plane, in degrees. Atan of y/x only covers -90 to 90, so
-        ' opposite directions give the same value. For (3,4,0) it is 53.1301. With x = 0 it is
-        ' ±90, or NaN when y is also 0.
-        Dim myWinkelalpha As Double = Math.Atan((y) / x) * 180 / Math.PI
+        ' This is the angle in the XY plane, in degrees. Atan2 covers -180 to 180, so
+        ' opposite directions give different values. For (3,4,0) it is 53.1301. With x = 0 it
+        ' is ±90, or 0 when y is also 0.
+        Dim myWinkelalpha As Double = Math.Atan2(y, x) * 180 / Math.PI
 
         Dim myWinkelalpharad As Double = Math.Atan((y) / x)
 
@@ -1065,24 +1068,23 @@ Public Class agie_pp_HMI
         writer.WriteString(quali)
         writer.WriteEndElement()
         writer.WriteStartElement("PrepDepth")
-        ' Depth and tool length are passed to WriteString as they are, not formatted with
-        ' nbfi.
-        writer.WriteString(mytempList(0).KavitaetsTiefe)
+        ' Depth and tool length are formatted with nbfi, like the other numbers.
+        writer.WriteString(mytempList(0).KavitaetsTiefe.ToString(nbfi))
         writer.WriteEndElement()
         writer.WriteStartElement("EDMDepth")
-        writer.WriteString(mytempList(0).KavitaetsTiefe)
+        writer.WriteString(mytempList(0).KavitaetsTiefe.ToString(nbfi))
 
         writer.WriteEndElement()
         writer.WriteStartElement("AdjDepth")
-        writer.WriteString(mytempList(0).KavitaetsTiefe)
+        writer.WriteString(mytempList(0).KavitaetsTiefe.ToString(nbfi))
         writer.WriteEndElement()
 
         writer.WriteStartElement("ToolLength")
-        writer.WriteString(mytempList(0).Totalhoehe)
+        writer.WriteString(mytempList(0).Totalhoehe.ToString(nbfi))
 
         writer.WriteEndElement()
         writer.WriteStartElement("PrepToolLength")
-        writer.WriteString(mytempList(0).Totalhoehe)
+        writer.WriteString(mytempList(0).Totalhoehe.ToString(nbfi))
         writer.WriteEndElement()
         writer.WriteStartElement("PrepGCycle")
         writer.WriteString(range1.ToString(nbfi))
