@@ -496,7 +496,9 @@ Public Class agie_vision2_pp
                 posCount = 1
             End If
 
-            sw.WriteLine("      Pos" & posCount.ToString(nbfi) & "_" & el.Name)
+            If el.WorkTyp.AnzahlschlichtElektroden > 0 Or el.WorkTyp.AnzahlvorschlichtElektroden > 0 Or el.WorkTyp.AnzahlschruppElektroden > 0 Then
+                sw.WriteLine("      Pos" & posCount.ToString(nbfi) & "_" & el.Name)
+            End If
             oldEleName = el.Name
 
         Next
@@ -843,7 +845,7 @@ Public Class agie_vision2_pp
         Dim xhinten As String = " , je_dim)"
         Dim passo As Integer = count
         ' The order of the config list sets the code. The first entry gives 1, and a material not
-        ' in the list gives 0, written as "0000".
+        ' in the list also gives 1.
         Dim mate As Integer
         ' die reihenfolge geht von 1 bis 5
         Dim famName As New List(Of String)
@@ -857,7 +859,7 @@ Public Class agie_vision2_pp
         '$    '4' = Other
 
         mate = edmLink_Configuration.globalConfigVision.EdmMaterial.ToList.IndexOf(material) + 1
-        If mate = -1 Then mate = 1
+        If mate = 0 Then mate = 1
 
 
         alleZeilen.Add("Sub FAM_V" & FamZaehler.ToString(nbfi))
