@@ -88,10 +88,10 @@ Public Class agie_visionOs2_pp
 		Try
 			For Each item As String In parts
 				If item.Contains("Ra") Then
-					ra = Double.Parse(Replace(item, "Ra", "", , , CompareMethod.Binary))
+					ra = Double.Parse(Replace(item, "Ra", "", , , CompareMethod.Binary), nbfi)
 				End If
 				If item.Contains("VDI") Then
-					vdi = Double.Parse(Replace(item, "VDI", "", , , CompareMethod.Binary))
+					vdi = Double.Parse(Replace(item, "VDI", "", , , CompareMethod.Binary), nbfi)
 				End If
 			Next
 		Catch ex As Exception
@@ -117,7 +117,7 @@ Public Class agie_visionOs2_pp
 		Dim hoheZusammen As Double = Math.Abs(myWorkpiec.Koordinaten1.Z) + Math.Abs(myWorkpiec.Koordinaten2.Z)
 		Dim sichereHoehe2 As Double
 		If edmLink_Configuration.globalConfigVisionOs2.VerwendeSichereHoehe = True Then
-			sichereHoehe2 = CDbl(edmLink_Configuration.globalConfigVisionOs2.SichereHoehe.ToString(nbfi))
+			sichereHoehe2 = edmLink_Configuration.globalConfigVisionOs2.SichereHoehe
 		Else
 			sichereHoehe2 = 0
 		End If
@@ -185,10 +185,10 @@ Public Class agie_visionOs2_pp
 		Try
 			For Each item As String In parts
 				If item.Contains("Ra") Then
-					ra = Double.Parse(Replace(item, "Ra", "", , , CompareMethod.Binary))
+					ra = Double.Parse(Replace(item, "Ra", "", , , CompareMethod.Binary), nbfi)
 				End If
 				If item.Contains("VDI") Then
-					vdi = Double.Parse(Replace(item, "VDI", "", , , CompareMethod.Binary))
+					vdi = Double.Parse(Replace(item, "VDI", "", , , CompareMethod.Binary), nbfi)
 				End If
 			Next
 		Catch ex As Exception
@@ -461,7 +461,9 @@ Public Class agie_visionOs2_pp
 			Else
 				count = 1
 			End If
-			sw.WriteLine("      Pos" + count.ToString() + "_" + ele.Name)
+			If ele.WorkTyp.AnzahlschlichtElektroden > 0 Or ele.WorkTyp.AnzahlvorschlichtElektroden > 0 Or ele.WorkTyp.AnzahlschruppElektroden > 0 Then
+				sw.WriteLine("      Pos" + count.ToString() + "_" + ele.Name)
+			End If
 			elenameLast = ele.Name
 		Next
 
@@ -510,6 +512,7 @@ Public Class agie_visionOs2_pp
 		' path starting with "\".
 		Dim elektrodeDateiName As String = System.IO.Path.GetFileNameWithoutExtension(filename) + ".SBL"
 		Dim sw As New IO.StreamWriter(elektrodePfadName + "\" + elektrodeDateiName)
+		Try
 
 		'wird nur einmal benoetigt
 		Dim WerkstueckMenge As Integer = 0
@@ -550,7 +553,9 @@ Public Class agie_visionOs2_pp
 
 		erzeugeSubMain(myWerkstueckNeutralListe, myExportElektrodenListe, sw)
 
-		sw.Close()
+		Finally
+			sw.Close()
+		End Try
 
 		Dim fi = New System.IO.FileInfo(elektrodePfadName + "\" + elektrodeDateiName)
 
