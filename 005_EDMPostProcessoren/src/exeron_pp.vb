@@ -55,7 +55,7 @@ Public Class exeron_pp
             settIn.Encoding = System.Text.Encoding.GetEncoding(1252)
             settIn.NamespaceHandling = Xml.NamespaceHandling.OmitDuplicates
             settIn.OmitXmlDeclaration = False
-            Dim writer As System.Xml.XmlWriter = System.Xml.XmlWriter.Create(filename, settIn)
+            Using writer As System.Xml.XmlWriter = System.Xml.XmlWriter.Create(filename, settIn)
             ' The declaration is written by hand to carry standalone='yes', so it has to be the
             ' first thing sent to the writer.
             writer.WriteProcessingInstruction("xml", "version='1.0' standalone='yes'")      'schreibt <xml version="1.0" standalone="yes"?>                                    
@@ -196,6 +196,7 @@ Public Class exeron_pp
             myRootKnoten.WriteTo(writer)
             writer.WriteEndDocument()
             writer.Close()
+            End Using
             ausgabelist.Add(New System.IO.FileInfo(filename))
         End If
         Return ausgabelist
