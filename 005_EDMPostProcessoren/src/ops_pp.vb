@@ -53,6 +53,7 @@ Public Class ops_pp
             Functions.myEnvrionment.AusgabeDatei = System.IO.Path.GetFileNameWithoutExtension(NEwfile)
             ' An existing file with the same name is overwritten.
             sw = New IO.StreamWriter(NEwfile)
+            Try
             Dim ElektrodenCount As Integer = 0
             Dim ElektrodenNummer As Integer = edmLink_Configuration.globalConfigOps.ZaehlerFuerElektrode
             Dim DBID As Integer = edmLink_Configuration.globalConfigOps.ZaehlerFuerElektrodenDB
@@ -221,7 +222,9 @@ Public Class ops_pp
 
             ' Closing flushes the buffered lines. The file is added to the result only after
             ' that.
-            sw.Close()
+            Finally
+                sw.Close()
+            End Try
             myfileinfo.Add(New FileInfo(NEwfile))
         End If
         Return myfileinfo
