@@ -347,7 +347,9 @@ Public Class VisiXMLParser
             End If
         End If
         '############################ Extrahiere Absatz ############################
-        myData.Absatz.Aktive = CBool(Convert.ToInt32(extrahiereausNode(node, "create_heel"), nou))
+        If CheckNumm(extrahiereausNode(node, "create_heel")) Then
+            myData.Absatz.Aktive = (Convert.ToDouble(extrahiereausNode(node, "create_heel"), nou) <> 0)
+        End If
 
         '############################ Extrahiere Absatz Radius #####################
         If CheckNumm(extrahiereausNode(node, "heel_radius")) Then
