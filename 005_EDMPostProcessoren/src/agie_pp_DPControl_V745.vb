@@ -18,13 +18,17 @@ Public Class agie_pp_DPControl_V745
     Dim nbfi As New System.Globalization.NumberFormatInfo()
     Sub New()
         nbfi.CurrencyDecimalSeparator = "."
-        ' Within this class, zaehlerfuerPoints is set to 1 only here, once per instance, whereas
-        ' zaehlerfuerEleMenge is set to 1 at the start of every export.
+        ' zaehlerfuerPoints is set to 1 here and again at the start of every export, like
+        ' zaehlerfuerEleMenge.
         zaehlerfuerPoints = 1
     End Sub
 
     Public Function exportierePP(ByVal elektrodenListe As List(Of ElektrodenDaten), ByVal myWerkstueckNeutralListe As List(Of Werkstueck), ByVal filename As String) As List(Of System.IO.FileInfo) Implements EDM_PP.exportierePP
         zaehlerfuerEleMenge = 1
+        zaehlerfuerPoints = 1
+        ' Entries of one name are put together, in the order in which their names first occur,
+        ' as the shapes number their points. The caller's list stays as it is.
+        elektrodenListe = elektrodenListe.OrderBy(Function(e) elektrodenListe.FindIndex(Function(x) x.Name = e.Name)).ToList()
         Dim resultDateien = New List(Of System.IO.FileInfo)
         ' Visual Basic treats Nothing as "" when comparing strings, so both Nothing and an empty
         ' filename skip the export and return an empty list.
@@ -36,6 +40,7 @@ Public Class agie_pp_DPControl_V745
             myEnvrionment.AusgabeDatei = System.IO.Path.GetFileNameWithoutExtension(filename)
             'Write a New file.
             Dim writer As New XmlTextWriter(filename, System.Text.Encoding.GetEncoding(1252))
+            Try
             writer.WriteStartDocument(True)
             writer.Formatting = Formatting.Indented
             ' Indented with an indentation of 0 puts each element on its own line with no leading
@@ -81,7 +86,9 @@ Public Class agie_pp_DPControl_V745
             writer.WriteEndElement()
             writer.WriteEndDocument()
             ' Close writes any buffered output to the file before the FileInfo is created.
+            Finally
             writer.Close()
+            End Try
             resultDateien.Add(New System.IO.FileInfo(filename))
         End If
         Return resultDateien
@@ -104,10 +111,10 @@ Public Class agie_pp_DPControl_V745
         ' example below. With hyp 0, Double division gives NaN here rather than an exception.
         Dim endwinkel = Math.Acos(diffz / hyp) * 180 / Math.PI
         Dim winkel = Math.Acos(diffz / hyp)
-        ' Atan returns -90 to 90 degrees, so directions 180 degrees apart in XY give the same
-        ' AngleX. With diffx 0, Double division gives plus or minus infinity and the angle is plus
-        ' or minus 90; with diffx and diffy both 0 it is NaN.
-        Dim startwinkel = Math.Atan(diffy / diffx) * 180 / Math.PI
+        ' Atan2 returns -180 to 180 degrees, so directions 180 degrees apart in XY give different
+        ' AngleX values. With diffx 0 the angle is plus or minus 90; with diffx and diffy both 0 it
+        ' is 0.
+        Dim startwinkel = Math.Atan2(diffy, diffx) * 180 / Math.PI
         Dim winkel2 = Math.Atan(diffy / diffx)
 
         Dim distanz As Double = 20
@@ -741,16 +748,16 @@ Public Class agie_pp_DPControl_V745
         writer.WriteString(Trim(Replace(mytempList(0).Qualitaet, "VDI", "")))
         writer.WriteEndElement()
         writer.WriteStartElement("PrepDepth")
-        writer.WriteString(mytempList(0).KavitaetsTiefe)
+        writer.WriteString(mytempList(0).KavitaetsTiefe.ToString(nbfi))
         writer.WriteEndElement()
         writer.WriteStartElement("EDMDepth")
-        writer.WriteString(mytempList(0).KavitaetsTiefe)
+        writer.WriteString(mytempList(0).KavitaetsTiefe.ToString(nbfi))
         writer.WriteEndElement()
         writer.WriteStartElement("AdjDepth")
-        writer.WriteString(mytempList(0).KavitaetsTiefe)
+        writer.WriteString(mytempList(0).KavitaetsTiefe.ToString(nbfi))
         writer.WriteEndElement()
         writer.WriteStartElement("ToolLength")
-        writer.WriteString(mytempList(0).Totalhoehe)
+        writer.WriteString(mytempList(0).Totalhoehe.ToString(nbfi))
         writer.WriteEndElement()
         writer.WriteStartElement("PrepToolLength")
         writer.WriteString("0")
@@ -1361,9 +1368,9 @@ Public Class agie_pp_DPControl_V745
         ' 1 and shape 1; B gets points from 3, tools from 4 and shape 2.
         For Each elektrode In uniqueNames.myUniqueList
             elektrode.StartwertPoints = startPointCount
-            ' The point range per Name is only contiguous when elektrodenListe keeps equal names
-            ' together, in the same order as myUniqueList, and every entry produced a Point in
-            ' createAgieXMLJPoint.
+            ' The point range per Name is contiguous because exportierePP keeps equal names
+            ' together, in the same order as myUniqueList, as long as every entry produced a Point
+            ' in createAgieXMLJPoint.
             startPointCount += zaehleAnzahl(elektrodenListe, elektrode)
             ' These start numbers must line up with createAgieXMLJTool, which also counts from 1
             ' along myUniqueList. That holds while getGesamtAnzahlElektroden equals the four
@@ -1374,7 +1381,7 @@ Public Class agie_pp_DPControl_V745
             shapeCount += 1
             ' Every entry of elektrodenListe with this Name is replaced by elektrode, so the
             ' numbers just set are what definiereAgieXMLShape2 and createAgieXMLJStep read later.
-            ' The list object is the caller's, so the caller sees these replacements as well.
+            ' The list is exportierePP's sorted copy, so the caller's list is not changed.
             For i = 0 To elektrodenListe.Count - 1
                 If elektrodenListe(i).Name = elektrode.Name Then
                     elektrodenListe(i) = elektrode
