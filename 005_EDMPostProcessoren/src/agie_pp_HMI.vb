@@ -44,6 +44,9 @@ Public Class agie_pp_HMI
         ' ranges at 1, so the Tool N values and the shape tool ranges match.
         zaehlerfuerEleMenge = 1
         zaehlerfuerPoints = 1
+        ' Entries of one name are put together, in the order in which their names first occur,
+        ' as the shapes number their points. The caller's list stays as it is.
+        elektrodenListe = elektrodenListe.OrderBy(Function(e) elektrodenListe.FindIndex(Function(x) x.Name = e.Name)).ToList()
         Dim myFilesString As New List(Of FileInfo)
 
         ' In VB, comparing a string with Nothing treats Nothing as "". Both a null and an
@@ -81,9 +84,8 @@ Public Class agie_pp_HMI
 
             writer.WriteEndElement() '/pieces 
             ' Point N values follow the order of elektrodenListe. The shapes count their point
-            ' ranges per name, starting at 1. The two agree only when entries with the same
-            ' name sit next to each other in the list and each entry has at least one
-            ' electrode count above zero.
+            ' ranges per name, starting at 1. The two agree only when each entry has at least
+            ' one electrode count above zero.
             writer.WriteStartElement("Points")
 
             createAgieXMLJPoint(elektrodenListe, writer)
@@ -2193,9 +2195,9 @@ Public Class agie_pp_HMI
             For i2 As Integer = 0 To (elektrodenListe.Count - 1)
 
                 If elektrodenListe(i2).Name = itemli.Name Then
-                    ' Every entry of this name is overwritten by itemli as a whole, not just
-                    ' its start values. This is what puts the start values into the entries
-                    ' collected for the shapes below.
+                    ' Every entry of this name in the sorted copy is overwritten by itemli as a
+                    ' whole, not just its start values. This is what puts the start values into
+                    ' the entries collected for the shapes below.
                     elektrodenListe(i2) = itemli
                 End If
             Next
