@@ -857,11 +857,11 @@ Public Class agie_pp_DPControl_V700V2
         writer.WriteEndElement()
 
         writer.WriteStartElement("ToolLength")
-        writer.WriteString(mytempList(0).Totalhoehe)
+        writer.WriteString(mytempList(0).Totalhoehe.ToString(nbfi))
         writer.WriteEndElement()
 
         writer.WriteStartElement("PrepToolLength")
-        writer.WriteString(mytempList(0).Totalhoehe)
+        writer.WriteString(mytempList(0).Totalhoehe.ToString(nbfi))
         writer.WriteEndElement()
 
         writer.WriteStartElement("PrepWearSpeedPriority")
