@@ -549,6 +549,7 @@ Public Class agie_vision2_pp
         Dim myElektrodenNeutralListe As New List(Of ElektrodenDaten)
 
         sw = New StreamWriter(filePath & "\" & neuesFilename)
+        Try
 
         For i As Integer = 0 To elektrodenListe.Count - 1
             myElektrodenNeutralListe.Add(elektrodenListe(i))
@@ -585,7 +586,9 @@ Public Class agie_vision2_pp
 
         erzeugeSubMain(myWerkstueckNeutralListe, myElektrodenNeutralListe, sw)
 
-        sw.Close()
+        Finally
+            sw.Close()
+        End Try
 
         Return New FileInfo(filePath & "\" & neuesFilename)
     End Function
