@@ -49,4 +49,57 @@ Public Class AgieJobTests
                      job.Element("Steps").Elements("Step").Select(Function(s) s.Attribute("Num_Tool").Value & ":" & s.Attribute("Num_Point").Value))
     End Sub
 
+    <Theory>
+    <InlineData(GetType(agie_pp_HMI))>
+    <InlineData(GetType(agie_pp_DPControl_V745))>
+    <InlineData(GetType(agie_pp_DPControl_V700V2))>
+    Public Sub GetrennteGleichnamigeElektrodenUndSchraegeAchse(ByVal typ As Type)
+        Dim daten = LeseElektroden()
+        Dim e1 = daten.myElektrodenNeutralListe(0)
+        ' E1's axis leans towards -X at 45 degrees; a second E1 follows E2
+        e1.Koordinaten1.X -= 22
+        daten.myElektrodenNeutralListe(0) = e1
+        daten.myElektrodenNeutralListe.Add(e1)
+        Dim datei = Path.Combine(NeuerOrdner(), "Job3.xmlj")
+
+        Exportiere(typ, daten, datei)
+
+        Dim job = XDocument.Load(datei).Root.Element("Job")
+        Dim punkte = job.Element("Points").Elements("Point").ToList()
+        ' the points of E1 come first, as the shape of E1 claims points 1-2
+        Assert.Equal({"1", "1", "2"}, punkte.Select(Function(p) p.Element("CavityType").Value))
+        Assert.Equal({"1-2", "3"}, job.Element("Shapes").Elements("Shape").Select(Function(f) f.Element("JobReportPointList").Value))
+        Assert.Equal("180.0000", punkte(0).Element("AngleX").Value)
+        Assert.Equal("45.0000", punkte(0).Element("AngleZ").Value)
+        If job.Element("Steps") IsNot Nothing Then
+            Assert.Equal({"1:1", "1:2", "2:1", "2:2", "3:3"},
+                         job.Element("Steps").Elements("Step").Select(Function(s) s.Attribute("Num_Tool").Value & ":" & s.Attribute("Num_Point").Value))
+        End If
+    End Sub
+
+    <Theory>
+    <InlineData(GetType(agie_pp_HMI))>
+    <InlineData(GetType(agie_pp_DPControl_V745))>
+    <InlineData(GetType(agie_pp_DPControl_V700V2))>
+    Public Sub ElektrodenlaengeMitPunktAuchUnterDeutscherKultur(ByVal typ As Type)
+        Dim daten = LeseElektroden()
+        Dim e1 = daten.myElektrodenNeutralListe(0)
+        e1.Totalhoehe = 60.5
+        e1.KavitaetsTiefe = 12.5
+        daten.myElektrodenNeutralListe(0) = e1
+        Dim datei = Path.Combine(NeuerOrdner(), "Job4.xmlj")
+        Dim kultur = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Exportiere(typ, daten, datei)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = kultur
+        End Try
+
+        Dim job = XDocument.Load(datei).Root.Element("Job")
+        Dim form = job.Element("Shapes").Element("Shape")
+        Assert.Equal("60.5", form.Descendants("ToolLength").First().Value)
+        Assert.DoesNotContain(",", form.Descendants("EDMDepth").First().Value)
+    End Sub
+
 End Class

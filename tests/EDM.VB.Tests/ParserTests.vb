@@ -40,4 +40,15 @@ Public Class ParserTests
         Assert.Equal("Werkstück in Xml fehlerhaft, bitte überprüfen!", ex.Message)
     End Sub
 
+    <Fact>
+    Public Sub ElektrodeOhneAbsatzfeldWirdOhneAbsatzGelesen()
+        Dim datei = Path.Combine(NeuerOrdner(), "ohneAbsatz.xml")
+        File.WriteAllText(datei, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Daten", "Elektroden.xml")).Replace("<V_PAR name=""create_heel"">0</V_PAR>", ""))
+
+        Dim daten = New VisiXMLParser().Parse(datei)
+
+        Assert.Equal(2, daten.myElektrodenNeutralListe.Count)
+        Assert.False(daten.myElektrodenNeutralListe(0).Absatz.Aktive)
+    End Sub
+
 End Class

@@ -26,4 +26,35 @@ Public Class VisionTests
         Assert.Contains("LP_Create(FAMILY,""E1""", File.ReadAllText(Path.Combine(ordner, "Job1.SCS")))
     End Sub
 
+    <Theory>
+    <InlineData(GetType(agie_vision2_pp))>
+    <InlineData(GetType(agie_visionOs2_pp))>
+    Public Sub NurPolierteElektrodeFremdesMaterialUndRaWertUnterDeutscherKultur(ByVal typ As Type)
+        Dim daten = LeseElektroden()
+        Dim e1 = daten.myElektrodenNeutralListe(0)
+        e1.Material = "Messing"
+        e1.WorkTyp.schruppQualität = "Ra0.8"
+        daten.myElektrodenNeutralListe(0) = e1
+        Dim e2 = daten.myElektrodenNeutralListe(1)
+        e2.WorkTyp.AnzahlschlichtElektroden = 0
+        e2.WorkTyp.AnzahlPolishElektroden = 1
+        daten.myElektrodenNeutralListe(1) = e2
+        Dim ordner = NeuerOrdner()
+        Dim kultur = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Exportiere(typ, daten, Path.Combine(ordner, "Job1.sbc"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = kultur
+        End Try
+
+        Dim skript = File.ReadAllText(Path.Combine(ordner, "Job1.SBL"))
+        ' no position Sub is written for E2, so Sub Main must not call one
+        Assert.DoesNotContain("Pos1_E2", skript)
+        ' Ra0.8 is read with its point, not as 8
+        Assert.DoesNotContain("""8,F,F", skript)
+        ' a material missing from the list falls back to the first entry
+        Assert.Contains("IDVU_MATERIALE, ""0001""", File.ReadAllText(Path.Combine(ordner, "Ele01.SFU")))
+    End Sub
+
 End Class
