@@ -155,12 +155,10 @@ Public Class agie_pp_DPControl_V700V2
         ' gives acos(0.8), about 36.87. If both coordinates coincide, D is 0 and the result is
         ' NaN.
         Dim myWinkel1 As Double = System.Math.Acos(dz / D) * 180 / System.Math.PI
-        Dim myWinkel2 As Double = System.Math.Acos(dz / D)
         ' Atan2 of dy and dx in degrees lies between -180 and 180, so opposite directions such as
         ' (1,1) and (-1,-1) give 45 and -135. With dx = 0 the result is 90 or -90 when dy is not
         ' 0, and 0 when both are 0.
         Dim myWinkel3 As Double = System.Math.Atan2(dy, dx) * 180 / System.Math.PI
-        Dim myWinkel4 As Double = System.Math.Atan(dy / dx)
         ' This is the distance by which the Positiv point lies past Koordinaten1. That branch also
         ' writes it as FromDistance.
         Dim myseg As Double = 20

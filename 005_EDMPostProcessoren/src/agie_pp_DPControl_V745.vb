@@ -110,12 +110,10 @@ Public Class agie_pp_DPControl_V745
         ' This is the angle between the direction and the Z axis, 0 to 180 degrees; it is 0 in the
         ' example below. With hyp 0, Double division gives NaN here rather than an exception.
         Dim endwinkel = Math.Acos(diffz / hyp) * 180 / Math.PI
-        Dim winkel = Math.Acos(diffz / hyp)
         ' Atan2 returns -180 to 180 degrees, so directions 180 degrees apart in XY give different
         ' AngleX values. With diffx 0 the angle is plus or minus 90; with diffx and diffy both 0 it
         ' is 0.
         Dim startwinkel = Math.Atan2(diffy, diffx) * 180 / Math.PI
-        Dim winkel2 = Math.Atan(diffy / diffx)
 
         Dim distanz As Double = 20
         Dim deltaX As Double = 0

@@ -150,13 +150,10 @@ Public Class agie_pp_HMI
         ' This is the angle between the vector and +Z, in degrees, from 0 to 180. For (3,4,0)
         ' it is 90. With a length of 0 it is NaN, and it is then written as "NaN".
         Dim myWinkelB As Double = Math.Acos((z) / myLaenge) * 180 / Math.PI
-        Dim myWinkel As Double = Math.Acos((z) / myLaenge)
         ' This is the angle in the XY plane, in degrees. Atan2 covers -180 to 180, so
         ' opposite directions give different values. For (3,4,0) it is 53.1301. With x = 0 it
         ' is ±90, or 0 when y is also 0.
         Dim myWinkelalpha As Double = Math.Atan2(y, x) * 180 / Math.PI
-
-        Dim myWinkelalpharad As Double = Math.Atan((y) / x)
 
         ' The reference point lies on the line from Koordinaten2 through Koordinaten1,
         ' FromDistance beyond Koordinaten1. For (3,4,0) it is (15, 20, 0), because 3/5·25 = 15

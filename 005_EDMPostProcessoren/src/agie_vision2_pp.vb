@@ -281,11 +281,6 @@ Public Class agie_vision2_pp
             Dim diffx3 As Double = myElektrodenDaten.Koordinaten1.X - myElektrodenDaten.Koordinaten2.X
             Dim diffy3 As Double = myElektrodenDaten.Koordinaten1.Y - myElektrodenDaten.Koordinaten2.Y
             Dim diffz3 As Double = myElektrodenDaten.Koordinaten1.Z - myElektrodenDaten.Koordinaten2.Z
-            Dim along As Double = Sqrt(diffx3 ^ 2 + diffy3 ^ 2 + diffz3 ^ 2)
-            Dim winkelz As Double = Acos(diffz3 / along) * 180 / PI
-            Dim winkely As Double = Acos(diffz3 / along)
-            Dim winkelx As Double = Atan(diffy3 / diffx3) * 180 / PI
-            Dim winkel As Double = Atan(diffy3 / diffx3)
 
             Dim startx As Double = myElektrodenDaten.Koordinaten1.X
             Dim starty As Double = myElektrodenDaten.Koordinaten1.Y

@@ -254,11 +254,6 @@ Public Class agie_visionOs2_pp
 			Dim dY As Double = myElektrodenDaten.Koordinaten1.Y - myElektrodenDaten.Koordinaten2.Y
 			Dim dZ As Double = myElektrodenDaten.Koordinaten1.Z - myElektrodenDaten.Koordinaten2.Z
 
-			Dim L = Math.Sqrt(dX ^ 2 + dY ^ 2 + dZ ^ 2)
-			Dim beta = Math.Acos(dZ / L) * 180 / Math.PI 'winkel zum Z' 'alpha'
-			Dim beta2 = Math.Acos(dZ / L)
-			Dim alpha = Math.Atan(dY / dX) * 180 / Math.PI 'Winkel zum x'gamma'
-			Dim alpha2 = Math.Atan(dY / dX)
 			Dim Px As Double = myElektrodenDaten.Koordinaten1.X
 			Dim Py As Double = myElektrodenDaten.Koordinaten1.Y
 			Dim Pz As Double = myElektrodenDaten.Koordinaten1.Z
