@@ -49,6 +49,9 @@ Public Class agie_pp_DPControl_V700V2
         'zaehler bei neuem Export auf Eins setzen
         Functions.zaehlerfuerEleMenge = 1
         Functions.zaehlerfuerPoints = 1
+        ' Entries of one name are put together, in the order in which their names first occur,
+        ' as the shapes number their points. The caller's list stays as it is.
+        gewählteElektroden = gewählteElektroden.OrderBy(Function(e) gewählteElektroden.FindIndex(Function(x) x.Name = e.Name)).ToList()
         ' Sicherstellung das die Liste immer leer vorliegt
         Dim mySavePPXliste As New System.Collections.Generic.List(Of FileInfo)
         ' Test ob Ausgabe in Dateipfad oder in Verzeichnis erfolgt
@@ -1614,24 +1617,15 @@ Public Class agie_pp_DPControl_V700V2
         ' Point numbers come from the shared counter and advance only for entries with at least
         ' one pass. Shapes count every entry of a name, so the two numberings agree only when
         ' every entry has at least one pass.
-        Dim myNProcessingList As New NamePrüfer
         For index = 0 To elektrodenListe.Count - 1
-            myNProcessingList.Add(elektrodenListe(index))
-        Next
-        ' Points are written grouped by name in the order of myUniqueList, as the shapes number them.
-        For Each element In myNProcessingList.myUniqueList
-            For index = 0 To elektrodenListe.Count - 1
-                If elektrodenListe(index).Name = element.Name Then
-                    If elektrodenListe(index).WorkTyp.AnzahlschlichtElektroden > 0 Or elektrodenListe(index).WorkTyp.AnzahlvorschlichtElektroden > 0 Or elektrodenListe(index).WorkTyp.AnzahlPolishElektroden > 0 Or elektrodenListe(index).WorkTyp.AnzahlschruppElektroden > 0 Then
+            If elektrodenListe(index).WorkTyp.AnzahlschlichtElektroden > 0 Or elektrodenListe(index).WorkTyp.AnzahlvorschlichtElektroden > 0 Or elektrodenListe(index).WorkTyp.AnzahlPolishElektroden > 0 Or elektrodenListe(index).WorkTyp.AnzahlschruppElektroden > 0 Then
 #Disable Warning BC42016 ' Konvertierung von "Integer" in "String".
-                        ' The integer counter converts implicitly to the String parameter pID, giving
-                        ' plain digits.
-                        definiereAgieXMLPoints(Functions.zaehlerfuerPoints, elektrodenListe(index), writer)
+                ' The integer counter converts implicitly to the String parameter pID, giving
+                ' plain digits.
+                definiereAgieXMLPoints(Functions.zaehlerfuerPoints, elektrodenListe(index), writer)
 #Enable Warning BC42016 ' Konvertierung von "Integer" in "String".
-                        Functions.zaehlerfuerPoints = Functions.zaehlerfuerPoints + 1
-                    End If
-                End If
-            Next
+                Functions.zaehlerfuerPoints = Functions.zaehlerfuerPoints + 1
+            End If
         Next
     End Sub
 #End Region
@@ -1740,14 +1734,10 @@ Public Class agie_pp_DPControl_V700V2
             'ShapeNummer in die Liste eintragen
             For index2 = 0 To elektrodenListe.Count - 1
                 If elektrodenListe(index2).Name = element.Name Then
-                    ' Copying the start values and shape number of element into every entry with
-                    ' the same name makes them visible to the loop below. It also changes these
-                    ' values in the list the caller passed in; the other data of each entry stays.
-                    Dim eintrag = elektrodenListe(index2)
-                    eintrag.StartwertPoints = element.StartwertPoints
-                    eintrag.StartwertTools = element.StartwertTools
-                    eintrag.ShapeNummer = element.ShapeNummer
-                    elektrodenListe(index2) = eintrag
+                    ' Writing element back into every entry with the same name makes its start
+                    ' values and shape number visible to the loop below. The list is exportierePP's
+                    ' sorted copy, so the caller's list is not changed.
+                    elektrodenListe(index2) = element
                 End If
             Next
         Next
