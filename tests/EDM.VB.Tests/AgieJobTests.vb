@@ -88,13 +88,7 @@ Public Class AgieJobTests
         e1.KavitaetsTiefe = 12.5
         daten.myElektrodenNeutralListe(0) = e1
         Dim datei = Path.Combine(NeuerOrdner(), "Job4.xmlj")
-        Dim kultur = Threading.Thread.CurrentThread.CurrentCulture
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
-        Try
-            Exportiere(typ, daten, datei)
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = kultur
-        End Try
+        ExportiereUnterDeutscherKultur(typ, daten, datei)
 
         Dim job = XDocument.Load(datei).Root.Element("Job")
         Dim form = job.Element("Shapes").Element("Shape")

@@ -27,4 +27,14 @@ Module TestDaten
         Return pp.exportierePP(daten.myElektrodenNeutralListe, daten.myWerkstueckNeutralListe, dateiname)
     End Function
 
+    Function ExportiereUnterDeutscherKultur(ByVal typ As Type, ByVal daten As DatenAusVisi, ByVal dateiname As String) As List(Of FileInfo)
+        Dim kultur = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Return Exportiere(typ, daten, dateiname)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = kultur
+        End Try
+    End Function
+
 End Module

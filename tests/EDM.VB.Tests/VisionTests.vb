@@ -40,13 +40,7 @@ Public Class VisionTests
         e2.WorkTyp.AnzahlPolishElektroden = 1
         daten.myElektrodenNeutralListe(1) = e2
         Dim ordner = NeuerOrdner()
-        Dim kultur = Threading.Thread.CurrentThread.CurrentCulture
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
-        Try
-            Exportiere(typ, daten, Path.Combine(ordner, "Job1.sbc"))
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = kultur
-        End Try
+        ExportiereUnterDeutscherKultur(typ, daten, Path.Combine(ordner, "Job1.sbc"))
 
         Dim skript = File.ReadAllText(Path.Combine(ordner, "Job1.SBL"))
         ' no position Sub is written for E2, so Sub Main must not call one
