@@ -417,6 +417,17 @@ namespace MessenPP
                 programCode.Add("FN0: Q1014=" + Yfix.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; Y");
                 programCode.Add("FN0: Q1015=" + Zfix.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ; Z");
                 programCode.Add("; MESSZYKLUS 3D PROBE 444");
+                programCode.Add("TCH PROBE 444 ANTASTEN 3D ~");
+                programCode.Add("  Q263=" + Xfix.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ;1. PUNKT 1. ACHSE ~");
+                programCode.Add("  Q264=" + Yfix.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ;1. PUNKT 2. ACHSE ~");
+                programCode.Add("  Q294=" + Zfix.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ;1. PUNKT 3. ACHSE ~");
+                programCode.Add("  Q581=" + messpunkt.X_NormVector_Rel.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ;NORMALE HAUPTACHSE ~");
+                programCode.Add("  Q582=" + messpunkt.Y_NormVector_Rel.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ;NORMALE NEBENACHSE ~");
+                programCode.Add("  Q583=" + messpunkt.Z_NormVector_Rel.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ;NORMALE WKZ-ACHSE ~");
+                programCode.Add("  Q320=" + messweg.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ;SICHERHEITSABSTAND? ~");
+                programCode.Add("  Q260=" + Zraw.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " ;SICHERE HÖHE? ~");
+                programCode.Add("  QS400=\"" + messpunkt.MyTolerance.ToleranzMax.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + " " + messpunkt.MyTolerance.ToleranzMin.ToString("F" + globalConfigSystem.AnzahlKommastellenBeiMilimeter, CultureInfo.InvariantCulture) + "\" ;TOLERANZ ~");
+                programCode.Add("  Q309=0 ;FEHLERREAKTION");
                 programCode.Add("Q1010=Q151");
                 programCode.Add("Q1011=Q152");
                 programCode.Add("Q1012=Q153");

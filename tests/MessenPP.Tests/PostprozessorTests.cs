@@ -151,6 +151,16 @@ namespace MessenPP.Tests
             Assert.Contains(zeile, ohneNummer(exportiere((IPP)Activator.CreateInstance(pp), "H.h")));
         }
 
+        [Fact]
+        public void Heidenhain640Cyc444_TastetJedenPunktMitZyklus444An()
+        {
+            enthältFolge(ohneNummer(exportiere(new HeidenhainPP640Cyc444(), "C444.h")), "; MESSZYKLUS 3D PROBE 444", "TCH PROBE 444 ANTASTEN 3D ~",
+                "  Q263=20.0000 ;1. PUNKT 1. ACHSE ~", "  Q264=-4.0000 ;1. PUNKT 2. ACHSE ~", "  Q294=1.5000 ;1. PUNKT 3. ACHSE ~",
+                "  Q581=1.0000 ;NORMALE HAUPTACHSE ~", "  Q582=0.0000 ;NORMALE NEBENACHSE ~", "  Q583=0.0000 ;NORMALE WKZ-ACHSE ~",
+                "  Q320=3.5000 ;SICHERHEITSABSTAND? ~", "  Q260=13.0000 ;SICHERE HÖHE? ~", "  QS400=\"0.0300 -0.0200\" ;TOLERANZ ~",
+                "  Q309=0 ;FEHLERREAKTION", "Q1010=Q151");
+        }
+
         public static TheoryData<IPP, string> NcProgramme => new TheoryData<IPP, string>
         {
             { new HeidenhainPP430(), "H430.h" }, { new HeidenhainPP530Zyklus3(), "Z3.h" }, { new HeidenhainPP640Cyc444(), "C444.h" },
