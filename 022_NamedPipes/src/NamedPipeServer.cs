@@ -160,31 +160,41 @@ namespace NamedPipes
             StreamWriter writer = new StreamWriter(pipeStream);
 
 
-            while (true)
+            try
             {
-                if (token.IsCancellationRequested)
+                while (true)
                 {
-                    pipeStream.Close();
-                    pipeStream.Dispose();
-                    token.ThrowIfCancellationRequested();
+                    if (token.IsCancellationRequested)
+                    {
+                        pipeStream.Close();
+                        pipeStream.Dispose();
+                        return;
+                    }
+
+                    string temp;
+                    temp = reader.ReadLine();
+                    if (temp == null || temp == Nachricht.DISCONNECT)
+                    {
+                        break;
+                    }
+                    Nachricht dieNachricht = new Nachricht(temp);
+                    string antwort = bearbeiteNachricht(dieNachricht);
+
+                        writer.WriteLine(antwort);
+                        writer.Flush();
+
+
                 }
-
-                string temp;
-                temp = reader.ReadLine();
-                if (temp == null || temp == Nachricht.DISCONNECT)
-                {
-                    break;
-                }
-                Nachricht dieNachricht = new Nachricht(temp);
-                string antwort = bearbeiteNachricht(dieNachricht);
-
-                    writer.WriteLine(antwort);
-                    writer.Flush();
-
-
             }
-            pipeStream.Close();
-            pipeStream.Dispose();
+            catch (IOException)
+            {
+                // der Client hat die Verbindung abgebrochen
+            }
+            finally
+            {
+                pipeStream.Close();
+                pipeStream.Dispose();
+            }
         }
     }
 }
