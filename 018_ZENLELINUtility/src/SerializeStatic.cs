@@ -3,6 +3,7 @@ using System.Collections;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Reflection;
+using System.Runtime.Serialization;
 using System.Xml;
 using System.Xml.Serialization;
 
@@ -164,6 +165,12 @@ namespace ZENLELIN.Utility
         private static void Serialize(string name, object obj, XmlTextWriter xmlWriter)
         {
             Type type = obj.GetType();
+            if (obj is IDictionary)
+            {
+                // der XmlSerializer kann keine Dictionaries schreiben
+                new DataContractSerializer(type, name, string.Empty).WriteObject(xmlWriter, obj);
+                return;
+            }
 
             XmlAttributeOverrides xAttrOver = new XmlAttributeOverrides();
             XmlAttributes xAttrs = new XmlAttributes();
@@ -183,6 +190,10 @@ namespace ZENLELIN.Utility
         /// <returns>New object</returns>
         private static object Deserialize(string name, Type type, XmlReader xmlReader)
         {
+            if (type.GetInterface("IDictionary") != null)
+            {
+                return new DataContractSerializer(type, name, string.Empty).ReadObject(xmlReader);
+            }
             XmlAttributeOverrides xAttrOver = new XmlAttributeOverrides();
             XmlAttributes xAttrs = new XmlAttributes();
             xAttrs.XmlRoot = new XmlRootAttribute(name);

@@ -1,3 +1,4 @@
+using System.Collections.Generic;
 using System.IO;
 using edmLink_Configuration;
 using GlobalConfiguration;
@@ -5,8 +6,32 @@ using Xunit;
 
 namespace Base.Tests
 {
+    public static class EinstellungenMitTabelle
+    {
+        public static Dictionary<string, int> Zaehler = new Dictionary<string, int>();
+        public static List<string> Namen = new List<string>();
+        public static int Danach;
+    }
+
     public class ConfigTests
     {
+        [Fact]
+        public void StatischeKlasseMitDictionaryWirdGeschriebenUndGelesen()
+        {
+            string datei = Path.Combine(Path.GetTempPath(), "EinstellungenMitTabelle.xml");
+            EinstellungenMitTabelle.Zaehler = new Dictionary<string, int> { { "a", 1 }, { "b", 2 } };
+            EinstellungenMitTabelle.Namen = new List<string> { "x" };
+            EinstellungenMitTabelle.Danach = 5;
+            ZENLELIN.Utility.SerializeStatic.Serialize(typeof(EinstellungenMitTabelle), datei);
+            EinstellungenMitTabelle.Zaehler = new Dictionary<string, int>();
+            EinstellungenMitTabelle.Namen = new List<string>();
+            EinstellungenMitTabelle.Danach = 0;
+            ZENLELIN.Utility.SerializeStatic.Deserialize(typeof(EinstellungenMitTabelle), datei);
+            Assert.Equal(new Dictionary<string, int> { { "a", 1 }, { "b", 2 } }, EinstellungenMitTabelle.Zaehler);
+            Assert.Equal(new[] { "x" }, EinstellungenMitTabelle.Namen);
+            Assert.Equal(5, EinstellungenMitTabelle.Danach);
+        }
+
         [Fact]
         public void PfadeWerdenAusDerDateiGelesen()
         {
