@@ -314,6 +314,8 @@ namespace ZENLELIN.BaseGeo
                         }
                     }
                 }
+                // keine Zeile mit einem Wert ungleich Null: die Matrize ist nicht invertierbar
+                else return null;
             }
             // die rechte Hälfte der Matrix holen
             if (ident[n - 1, n - 1] == 0) return null;
