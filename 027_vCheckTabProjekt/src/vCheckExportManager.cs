@@ -150,7 +150,7 @@ namespace vCheckTabProjekt
                     "Hinweis", System.Windows.Forms.MessageBoxButtons.OKCancel, System.Windows.Forms.MessageBoxIcon.Information) == System.Windows.Forms.DialogResult.OK)
                 {
                     DatenModell.Utility.MessProjektSerialisierer.Serialize(DatenModell.Utility.UntermassCalculator_MessProjekt.passeUntermassAn(MessP, -1 * MessP.Berechnetes_Untermaß), fullFileNameWithExtension);
-                    return new List<System.IO.FileInfo>() { new System.IO.FileInfo(fullFileNameWithExtension) };
+                    return new List<System.IO.FileInfo>() { new System.IO.FileInfo(DatenModell.Utility.StringHelper.ChangeSuffix(fullFileNameWithExtension, ".nmp")) };
                 }
                 else
                     return new List<System.IO.FileInfo>();
@@ -158,7 +158,7 @@ namespace vCheckTabProjekt
             else
             {
                 DatenModell.Utility.MessProjektSerialisierer.Serialize(MessP, fullFileNameWithExtension);
-                return new List<System.IO.FileInfo>() { new System.IO.FileInfo(fullFileNameWithExtension) };
+                return new List<System.IO.FileInfo>() { new System.IO.FileInfo(DatenModell.Utility.StringHelper.ChangeSuffix(fullFileNameWithExtension, ".nmp")) };
             }
         }
 
