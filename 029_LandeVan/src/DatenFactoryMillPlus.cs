@@ -801,7 +801,7 @@ namespace LandeVan
                 datenG634.Z4 = (0);
             }
 
-            while (Config.globalConfigMillPlusG634.C1 <= (diameter1 * 1000) || Config.globalConfigMillPlusG634.C1 <= (diameter2 * 1000))
+            while (Config.globalConfigMillPlusG634.C1 <= (diameter1 * 1000) || Config.globalConfigMillPlusG634.C1 <= (diameter2 * 1000) || Config.globalConfigMillPlusG634.C1 <= (diameter3 * 1000) || Config.globalConfigMillPlusG634.C1 <= (diameter4 * 1000))
             {
                 Config.globalConfigMillPlusG634.C1 += 5;
             }
