@@ -88,7 +88,7 @@ namespace Messergebnisse
 
         public double getGrößteTolOben()
         {
-            double tolO = myErgebnisListe[0].ToleranzOben;
+            double tolO = myErgebnisListe.Count > 0 ? myErgebnisListe[0].ToleranzOben : 0;
             foreach (Ergebnis curErg in myErgebnisListe)
             {
                 if (curErg.ToleranzOben > tolO)
@@ -102,7 +102,7 @@ namespace Messergebnisse
 
         public double getGrößteTolUnten()
         {
-            double tolU = myErgebnisListe[0].ToleranzUnten;
+            double tolU = myErgebnisListe.Count > 0 ? myErgebnisListe[0].ToleranzUnten : 0;
             foreach (Ergebnis curErg in myErgebnisListe)
             {
                 if (curErg.ToleranzUnten < tolU)

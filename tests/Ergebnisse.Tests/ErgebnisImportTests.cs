@@ -40,6 +40,10 @@ namespace Ergebnisse.Tests
             Assert.Equal(1, liste.Ergebnisse[0].FlächenVektor.CZ, 9);
             Assert.Equal(0.005, liste.Ergebnisse[0].ToleranzOben, 9);
             Assert.Equal(-0.005, liste.Ergebnisse[0].ToleranzUnten, 9);
+            // eine geleerte Liste hat keine Toleranz
+            liste.Clear();
+            Assert.Equal(0, liste.getGrößteTolOben());
+            Assert.Equal(0, liste.getGrößteTolUnten());
         }
 
         [Fact]
