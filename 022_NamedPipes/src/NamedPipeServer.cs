@@ -166,8 +166,7 @@ namespace NamedPipes
                 {
                     if (token.IsCancellationRequested)
                     {
-                        pipeStream.Close();
-                        pipeStream.Dispose();
+                        // die Pipe schließt finally
                         return;
                     }
 
